@@ -25,7 +25,7 @@ Module Module1
             Connection_BazaWWW.Open()
 
         Catch ex As Exception
-            _writeFileLOG("BŁĄD => Ustal_PolaczeniaWWW (" & ex.Message & ")", _JKsoft_WS_Optima)
+            _writeFileLOG("BŁĄD => Ustal_PolaczeniaWWW (" & ex.Message & ")", _GarlaTo_WS_Optima)
         End Try
 
     End Sub
@@ -40,7 +40,7 @@ Module Module1
             Connection_BazaFirmowa.Open()
 
         Catch ex As Exception
-            _writeFileLOG("BŁĄD => Ustal_PolaczeniaFirmowa (" & ex.Message & ")", _JKsoft_WS_Optima)
+            _writeFileLOG("BŁĄD => Ustal_PolaczeniaFirmowa (" & ex.Message & ")", _GarlaTo_WS_Optima)
         End Try
 
     End Sub
@@ -55,7 +55,7 @@ Module Module1
             Connection_BazaKNF.Open()
 
         Catch ex As Exception
-            _writeFileLOG("BŁĄD => Ustal_PolaczeniaKNF (" & ex.Message & ")", _JKsoft_WS_Optima)
+            _writeFileLOG("BŁĄD => Ustal_PolaczeniaKNF (" & ex.Message & ")", _GarlaTo_WS_Optima)
         End Try
 
     End Sub
@@ -86,8 +86,8 @@ Module Module1
 
         Catch ex As Exception
             Tabela_Select = Nothing
-            _writeFileLOG("BŁĄD => Tabela_Select (" & Tekst_SQL & ")", _JKsoft_WS_Optima)
-            _writeFileLOG("BŁĄD => Tabela_Select (" & ex.Message & ")", _JKsoft_WS_Optima)
+            _writeFileLOG("BŁĄD => Tabela_Select (" & Tekst_SQL & ")", _GarlaTo_WS_Optima)
+            _writeFileLOG("BŁĄD => Tabela_Select (" & ex.Message & ")", _GarlaTo_WS_Optima)
         End Try
 
     End Function
@@ -111,7 +111,7 @@ Module Module1
             Tabela_Insert = CInt(Komenda.ExecuteScalar)
 
         Catch ex As Exception
-            _writeFileLOG("BŁĄD => Tabela_Insert (" & ex.Message & ")", _JKsoft_WS_Optima)
+            _writeFileLOG("BŁĄD => Tabela_Insert (" & ex.Message & ")", _GarlaTo_WS_Optima)
         End Try
 
     End Function
@@ -132,7 +132,7 @@ Module Module1
 
         Catch ex As Exception
             Tabela_WykonajPolecenie = 0
-            _writeFileLOG("BŁĄD => Tabela_WykonajPolecenie (" & ex.Message & ")", _JKsoft_WS_Optima)
+            _writeFileLOG("BŁĄD => Tabela_WykonajPolecenie (" & ex.Message & ")", _GarlaTo_WS_Optima)
         End Try
 
     End Function
@@ -157,7 +157,7 @@ Module Module1
             Tabela_WykonajPolecenie1 = temp_table
 
         Catch ex As Exception
-            _writeFileLOG("BŁĄD => Tabela_WykonajPolecenie (" & ex.Message & ")", _JKsoft_WS_Optima)
+            _writeFileLOG("BŁĄD => Tabela_WykonajPolecenie (" & ex.Message & ")", _GarlaTo_WS_Optima)
         End Try
 
     End Function
