@@ -56,7 +56,7 @@ Public Class Site1
 
         Session("EKSPORT_OPT_Load") = True
 
-        Response.Redirect("~/EKSPORT_OPT.aspx")
+        Response.Redirect("~/Eksport_OPT.aspx")
 
     End Sub
 
