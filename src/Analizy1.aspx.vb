@@ -229,6 +229,8 @@ Public Class Analizy1
 
     Protected Sub DropDownList_Region_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles DropDownList_Region.SelectedIndexChanged
         Session("Analizy1_Region") = Me.DropDownList_Region.SelectedValue
+        ' The salon of the old region is dropped, so the rebuild picks "Wszystkie salony" again.
+        Session("Analizy1_Salon") = Nothing
 
         Session("Analizy1_Load") = True
         Response.Redirect("~/Analizy1.aspx")

@@ -22,9 +22,9 @@ Public Class Analizy2
 
         Dim sql_MONTH_Pe_Data, sql_Pr_Osoba, sqlcommand, sql_tabela As String
         sql_MONTH_Pe_Data = ""
-        ' Maps quarter index 0 to 3 onto its three month numbers for the "in (...)" filters. This
-        ' runs before the quarter default below is filled in, so it uses the session value as it
-        ' stood on entry.
+        ' Maps quarter index 0 to 3 onto its three month numbers for the "in (...)" filters. The
+        ' quarter default is filled in first, so a first visit uses the overview's quarter.
+        If IsNothing(Session("Analizy2_Dodaj_Kwartal")) = True Then Session("Analizy2_Dodaj_Kwartal") = Session("Przeglad_Kwartal")
         Select Case Session("Analizy2_Dodaj_Kwartal")
             Case 0
                 sql_MONTH_Pe_Data = "1, 2, 3"
@@ -104,7 +104,7 @@ Public Class Analizy2
             'zasilenie fixe
             dt_Zs = Tabela_Select("isnull(sum(Zs_Bazowa),0) as [Zs_Bazowa]",
                                        "JK_Zs",
-                                       "(Zs_Salon like '" & Sql_Tekst(Session("Analizy2_Region")) & "%') AND (Zs_rok= " & Session("Przeglad_Rok") & " and Zs_miesiac in (" & sql_MONTH_Pe_Data.Replace(";", ",") & "))",
+                                       "(Zs_Salon like '" & Sql_Tekst(Session("Analizy2_Region")) & "%') AND (Zs_rok= " & Session("Analizy2_Dodaj_Rok") & " and Zs_miesiac in (" & sql_MONTH_Pe_Data.Replace(";", ",") & "))",
                                        "",
                                        "WWW")
             If dt_Zs.Rows.Count > 0 Then
@@ -116,7 +116,7 @@ Public Class Analizy2
             ' zasilenie niestandardowe
             dt_Zs_Niestandardowe = Tabela_Select("isnull(sum(Zs_Niestandardowe),0) as [Zs_Niestandardowe]",
                                                   "JK_Zs",
-                                                  "(Zs_Salon like '" & Sql_Tekst(Session("Analizy2_Region")) & "%') AND (Zs_rok= " & Session("Przeglad_Rok") & " and Zs_miesiac in (" & sql_MONTH_Pe_Data.Replace(";", ",") & "))",
+                                                  "(Zs_Salon like '" & Sql_Tekst(Session("Analizy2_Region")) & "%') AND (Zs_rok= " & Session("Analizy2_Dodaj_Rok") & " and Zs_miesiac in (" & sql_MONTH_Pe_Data.Replace(";", ",") & "))",
                                                   "",
                                                   "WWW")
             If dt_Zs_Niestandardowe.Rows.Count > 0 Then
@@ -129,7 +129,7 @@ Public Class Analizy2
             dt_Potracenia = Tabela_Select("isnull(sum(Pe_Wartosc),0) as [Pe_Wartosc]",
                                         "JK_Pe",
                                         IIf(Session("Button_Kierownik") Or Session("Button_KNF") Or Session("Button_Kontrolny"), " (Pe_Region = '" & Sql_Tekst(DropDownList_Region.SelectedValue.ToString.Trim) & "') and ", "") & " (Pe_Typ =2) " &
-                                        "and (Year(Pe_Data)= " & Session("Przeglad_Rok") & " and Month(Pe_Data) in (" & sql_MONTH_Pe_Data.Replace(";", ",") & ")) " &
+                                        "and (Year(Pe_Data)= " & Session("Analizy2_Dodaj_Rok") & " and Month(Pe_Data) in (" & sql_MONTH_Pe_Data.Replace(";", ",") & ")) " &
                                         IIf(Session("Button_Kierownik") = False And Session("Button_KNF") = False, " and Pe_Osoba = " & Session("Użytkownik_ID"), ""),
                                         "",
                                         "WWW")
