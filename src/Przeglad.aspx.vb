@@ -145,7 +145,7 @@ Public Class Przeglad
                         SQL_Tabela_Zasilenia = "JK_Zs"
 
                         TBL_Zasilenia = Tabela_Select(SQL_Salon_Zasilenia, SQL_Tabela_Zasilenia, "(" & SQL_Kwartal_Zasilenia & ") AND (Zs_Rok = " & _
-                                                             Session("Przeglad_Rok") & ") GROUP BY Zs_Salon HAVING      (Zs_Salon LIKE N'" & Session("Przeglad_Region") & "%')", "[salon]", "WWW")
+                                                             Session("Przeglad_Rok") & ") GROUP BY Zs_Salon HAVING      (Zs_Salon LIKE N'" & Session("Przeglad_Region") & "%')", IIf(Sort_Zasilenie <> "", Sort_Zasilenie, "[salon]"), "WWW")
 
                     Else
                         If Session("Button_KNF") Then
@@ -165,7 +165,7 @@ Public Class Przeglad
                                                                           "      Zs_ID AS [ID]"
                         SQL_Tabela_Zasilenia = "JK_Zs"
 
-                        TBL_Zasilenia = Tabela_Select(SQL_Salon_Zasilenia, SQL_Tabela_Zasilenia, "(Zs_Salon like '" & Session("Przeglad_Region") & "%') AND (Zs_rok= " & Session("Przeglad_Rok") & " and " & SQL_Kwartal_Zasilenia & ")", "[salon]", "WWW")
+                        TBL_Zasilenia = Tabela_Select(SQL_Salon_Zasilenia, SQL_Tabela_Zasilenia, "(Zs_Salon like '" & Session("Przeglad_Region") & "%') AND (Zs_rok= " & Session("Przeglad_Rok") & " and " & SQL_Kwartal_Zasilenia & ")", IIf(Sort_Zasilenie <> "", Sort_Zasilenie, "[salon]"), "WWW")
                     End If
 
 
@@ -201,7 +201,7 @@ Public Class Przeglad
                         Dim Tbl_Ogólem_Zs_Bazowa As DataTable
                         Tbl_Ogólem_Zs_Bazowa = Tabela_Select("sum(Zs_Bazowa) as [Zs_Bazowa]", "JK_Zs",
                                                    "(Zs_Salon like '" & Session("Przeglad_Region") & "%') AND (Zs_rok= " & Session("Przeglad_Rok") & " and " & SQL_Kwartal_Zasilenia & ")",
-                                                   Sort_Zasilenie, "WWW")
+                                                   "", "WWW")
 
                         Dim Ogólem_Zs_Bazowa_Kwota As Label = New Label()
                         Ogólem_Zs_Bazowa_Kwota.Visible = True
@@ -219,7 +219,7 @@ Public Class Przeglad
                         Dim Tbl_Ogólem_Zs_Niestandardowe As DataTable
                         Tbl_Ogólem_Zs_Niestandardowe = Tabela_Select("sum(Zs_Niestandardowe) as [Zs_Niestandardowe]", "JK_Zs",
                                                    "(Zs_Salon like '" & Session("Przeglad_Region") & "%') AND (Zs_rok= " & Session("Przeglad_Rok") & " and " & SQL_Kwartal_Zasilenia & ")",
-                                                   Sort_Zasilenie, "WWW")
+                                                   "", "WWW")
 
                         Dim Ogólem_Zs_Niestandardowe As Label = New Label()
                         Ogólem_Zs_Niestandardowe.Visible = True
@@ -552,6 +552,7 @@ Public Class Przeglad
                     Session("Wprowadzanie_Dodaj_Rok") = Session("Przeglad_Rok")
                     Session("Wprowadzanie_Dodaj_Kwartal") = Session("Przeglad_Kwartal")
                     Session("Wprowadzanie_Dodaj_Edycja_ID") = ID
+                    Session("Wprowadzanie_Powod") = Nothing
                     Session("Wprowadzanie_Edycja") = True
 
                     Response.Redirect("~/Wprowadzanie.aspx")
@@ -585,6 +586,7 @@ Public Class Przeglad
                     Session("Wprowadzanie_Dodaj_Rok") = Session("Przeglad_Rok")
                     Session("Wprowadzanie_Dodaj_Kwartal") = Session("Przeglad_Kwartal")
                     Session("Wprowadzanie_Dodaj_Edycja_ID") = ID
+                    Session("Wprowadzanie_Powod") = Nothing
                     Session("Wprowadzanie_Edycja") = True
 
                     Response.Redirect("~/Wprowadzanie.aspx")
@@ -716,6 +718,7 @@ Public Class Przeglad
 
     Protected Sub DropDownList_Region_SelectedIndexChanged(sender As Object, e As System.EventArgs) Handles DropDownList_Region.SelectedIndexChanged
         Session("Przeglad_Region") = DropDownList_Region.SelectedValue
+        Session("Wprowadzanie_Salon") = Nothing
         Session("Przeglad_Load") = True
         Response.Redirect("~/Przeglad.aspx")
     End Sub

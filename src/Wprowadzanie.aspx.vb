@@ -85,6 +85,15 @@ Public Class Wprowadzanie
             ' assumes.
             DropDownList_Kwartal.SelectedIndex = Session("Wprowadzanie_Dodaj_Kwartal")
 
+            ' Editing opens the entry in its own shop and date.
+            If Session("Wprowadzanie_Edycja") Then
+                Dim tabela_wpis As DataTable = Tabela_Select("*", "JK_Pe", "Pe_ID = " & Liczba(Session("Wprowadzanie_Dodaj_Edycja_ID")), "", "WWW")
+                If tabela_wpis.Rows.Count > 0 Then
+                    Session("Wprowadzanie_Salon") = tabela_wpis.Rows(0)("Pe_Salon")
+                    Session("Wprowadzanie_Dodaj_Data") = Format(tabela_wpis.Rows(0)("Pe_Data"), "yyyy-MM-dd")
+                End If
+            End If
+
             If IsNothing(Session("Wprowadzanie_Dodaj_Data")) = True Then
 
                 Session("Wprowadzanie_Dodaj_Data") = Format(Now, "yyyy-MM-dd")
@@ -246,7 +255,7 @@ Public Class Wprowadzanie
 
                             ' Pe_ZaOkres holds the month item text, a space and the year, as
                             ' written on save; it is split at the first space.
-                            DropDownList_Misiac_Uwzglednij.Text = Mid(tabela_edycja.Rows(0)("Pe_ZaOkres"), 1, InStr(tabela_edycja.Rows(0)("Pe_ZaOkres"), " "))
+                            DropDownList_Misiac_Uwzglednij.Text = Mid(tabela_edycja.Rows(0)("Pe_ZaOkres"), 1, InStr(tabela_edycja.Rows(0)("Pe_ZaOkres"), " ") - 1)
                             DropDownList_Misiac_Uwzglednij.Enabled = False
                             TextBox_Rok_Uwzglednij.Text = Mid(tabela_edycja.Rows(0)("Pe_ZaOkres"), InStr(tabela_edycja.Rows(0)("Pe_ZaOkres"), " ") + 1)
                             TextBox_Rok_Uwzglednij.Enabled = False
@@ -405,7 +414,6 @@ Public Class Wprowadzanie
                     ' plain GET of the page skips it.
                     Session("Wprowadzanie_Load") = False
 
-                    Button_Zapisz.Visible = True
                     Button_Zapisz.Focus()
 
 
