@@ -473,6 +473,8 @@ Public Class Knf
     End Sub
 
     Private Sub GridView1_RowCommand(sender As Object, e As GridViewCommandEventArgs) Handles GridView1.RowCommand
+        ' A header click raises RowCommand too (CommandName "Sort", argument not a row index).
+        If e.CommandName = "Sort" Then Exit Sub
         Dim pom_ID As Integer = -1
         For Each komorka As DataControlFieldCell In GridView1.Rows(e.CommandArgument).Cells
             If komorka.ContainingField.HeaderText = "ID" Then
@@ -511,6 +513,7 @@ Public Class Knf
         End If
         Session("Knf_SORT") = e.SortExpression
         Session("Knf_Load") = True
+        Response.Redirect("~/Knf.aspx")
 
     End Sub
     Public Sub New()
@@ -551,6 +554,8 @@ Public Class Knf
 
     End Sub
     Private Sub GridView_PPo_RowCommand(sender As Object, e As GridViewCommandEventArgs) Handles GridView_PPo.RowCommand
+        ' A header click raises RowCommand too (CommandName "Sort", argument not a row index).
+        If e.CommandName = "Sort" Then Exit Sub
         Dim pom_ID As Integer = -1
         For Each komorka As DataControlFieldCell In GridView_PPo.Rows(e.CommandArgument).Cells
             If komorka.ContainingField.HeaderText = "ID" Then
@@ -586,8 +591,11 @@ Public Class Knf
         End If
         Session("Knf_PPo_SORT") = e.SortExpression
         Session("Knf_Load") = True
+        Response.Redirect("~/Knf.aspx")
     End Sub
     Private Sub GridView_PPr_RowCommand(sender As Object, e As GridViewCommandEventArgs) Handles GridView_PPr.RowCommand
+        ' A header click raises RowCommand too (CommandName "Sort", argument not a row index).
+        If e.CommandName = "Sort" Then Exit Sub
         Dim pom_ID As Integer = -1
         For Each komorka As DataControlFieldCell In GridView_PPr.Rows(e.CommandArgument).Cells
             If komorka.ContainingField.HeaderText = "ID" Then
@@ -623,6 +631,7 @@ Public Class Knf
         End If
         Session("Knf_PPr_SORT") = e.SortExpression
         Session("Knf_Load") = True
+        Response.Redirect("~/Knf.aspx")
     End Sub
     Protected Sub Button_Anuluj_PPr_Click(sender As Object, e As EventArgs) Handles Button_Anuluj_PPr.Click
         Session("Button_Dodaj_PPr") = False

@@ -117,6 +117,7 @@ Public Class OPE_Szczegoly
                 TextBox_Login.Text = ""
                 TextBox_Haslo.Text = ""
                 RadioButtonList1.SelectedIndex = 3
+                Session("OPE_Szczegoly_Typ") = 1 ' the type shown (Oceniany) is saved unless changed
                 CheckBox_Eksport_OPT.Checked = False
                 ListBox1.SelectedIndex = -1
                 Panel2.Visible = False
