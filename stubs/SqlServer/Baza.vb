@@ -33,6 +33,8 @@ Public Module Baza
         Directory.CreateDirectory(katalog)
         Dim plik = Path.Combine(katalog, "pulpit.sqlite")
         Dim nowa = Not File.Exists(plik)
+        SqliteFunction.RegisterFunction(GetType(Wielkie))
+        SqliteFunction.RegisterFunction(GetType(BezWielkosci))
         Pol = New SqliteConnection("Data Source=" & plik & ";Version=3;")
         Pol.Open()
         If nowa Then
@@ -293,3 +295,20 @@ Public Module Baza
     End Function
 
 End Module
+
+' UPPER i porównanie NOCASE także dla polskich liter, jak na SQL Server (SQLite zmienia tylko ASCII).
+<SqliteFunction(Name:="UPPER", Arguments:=1, FuncType:=FunctionType.Scalar)>
+Public Class Wielkie
+    Inherits SqliteFunction
+    Public Overrides Function Invoke(args() As Object) As Object
+        Return If(TypeOf args(0) Is String, CStr(args(0)).ToUpperInvariant(), args(0))
+    End Function
+End Class
+
+<SqliteFunction(Name:="NOCASE", FuncType:=FunctionType.Collation)>
+Public Class BezWielkosci
+    Inherits SqliteFunction
+    Public Overrides Function Compare(a As String, b As String) As Integer
+        Return String.Compare(a, b, StringComparison.OrdinalIgnoreCase)
+    End Function
+End Class
