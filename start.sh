@@ -17,7 +17,8 @@ PATH="$PWD/stubs:$PATH" MONO_IOMAP=all nohup fastcgi-mono-server4 /applications=
 echo $! > run/fastcgi.pid
 nginx -p "$PWD/" -c nginx.conf
 for i in $(seq 1 120); do
-    curl -s -o /dev/null -m 60 http://127.0.0.1:8080/Logowanie.aspx && break
+    curl -sf -o /dev/null -m 60 http://127.0.0.1:8080/Logowanie.aspx && break
     sleep 1
 done
+curl -sf -o /dev/null -m 60 http://127.0.0.1:8080/ || { echo "The site does not answer: see run/fastcgi.log" >&2; exit 1; }
 echo "Pulpit premiowy: http://127.0.0.1:8080/"
