@@ -1,6 +1,7 @@
 ' Zastępczy SQL Server dla projektu JK_WWW_Pulpit_Premiowy (TDS nad SQLite). Ten plik: jedna baza SQLite dla
 ' wszystkich trzech katalogów (WWW, firmowy CDN, KNF), zakładana z plików seed, wykonywanie poleceń i dobór typów
-' kolumn wyniku (bit -> BITN, datetime -> DATETIMN, int -> INTN, decimal -> DECIMALN, tekst -> NVARCHAR).
+' kolumn wyniku (bit -> BITN, datetime -> DATETIMN, int -> INTN, decimal -> DECIMALN, tekst -> NVARCHAR); daty
+' wpisywane napisem, UPPER, NOCASE i LIKE jak na SQL Server.
 Imports System.Globalization
 Imports System.IO
 Imports System.Text.RegularExpressions
@@ -35,6 +36,7 @@ Public Module Baza
         Dim nowa = Not File.Exists(plik)
         SqliteFunction.RegisterFunction(GetType(Wielkie))
         SqliteFunction.RegisterFunction(GetType(BezWielkosci))
+        SqliteFunction.RegisterFunction(GetType(Podobne))
         Pol = New SqliteConnection("Data Source=" & plik & ";Version=3;")
         Pol.Open()
         If nowa Then
@@ -112,6 +114,7 @@ Public Module Baza
                 Wykonaj(napisy(0).Tekst, o, wiecej = 0, sqlite)
                 Continue For
             End If
+            DatyWNapisach(t)
             sqlite = NaSqlite(t)
             Dim slowo = If(t.Count > 0, t(0).Tekst.ToUpperInvariant(), "")
             Using c = Pol.CreateCommand()
@@ -153,6 +156,44 @@ Public Module Baza
                 End If
             End Using
         Next
+    End Sub
+
+    ' Napisy, które INSERT i UPDATE wpisują do kolumn datetime, zapisuje jak inne daty ('yyyy-MM-dd HH:mm:ss'); SQL Server
+    ' przy polskim loginie (DATEFORMAT dmy) przyjmuje też 'dd.MM.yyyy HH:mm:ss'. Napis, który nie jest datą, zostaje.
+    Private Sub DatyWNapisach(t As List(Of Tok))
+        If t.Count > 2 AndAlso t(0).Jest("UPDATE") Then
+            For i = 2 To t.Count - 1
+                If t(i).Rodzaj = 2 AndAlso t(i - 1).Jest("=") Then DataWNapisie(t(i - 2).Tekst, t(i))
+            Next
+        ElseIf t.Count > 0 AndAlso t(0).Jest("INSERT") Then
+            ' kolumny z pierwszego nawiasu, wartości z nawiasu po VALUES, parami według pozycji
+            Dim kolumny As New List(Of String), wartosci = False, gl = 0, poz = 0
+            For i = 1 To t.Count - 1
+                Dim k = t(i)
+                If k.Jest("VALUES") Then
+                    wartosci = True
+                ElseIf k.Jest("(") Then
+                    gl += 1 : If gl = 1 Then poz = 0
+                ElseIf k.Jest(")") Then
+                    gl -= 1
+                ElseIf gl = 1 AndAlso k.Jest(",") Then
+                    poz += 1
+                ElseIf gl = 1 AndAlso Not wartosci AndAlso k.Rodzaj <= 1 Then
+                    kolumny.Add(k.Tekst)
+                ElseIf gl = 1 AndAlso k.Rodzaj = 2 AndAlso poz < kolumny.Count AndAlso (t(i - 1).Jest("(") OrElse t(i - 1).Jest(",")) AndAlso
+                       i + 1 < t.Count AndAlso (t(i + 1).Jest(")") OrElse t(i + 1).Jest(",")) Then
+                    DataWNapisie(kolumny(poz), k)
+                End If
+            Next
+        End If
+    End Sub
+
+    Private Sub DataWNapisie(kolumna As String, k As Tok)
+        Dim d As Date
+        If TypyKolumn.ContainsKey(kolumna) AndAlso Regex.IsMatch(TypyKolumn(kolumna), "date|time", RegexOptions.IgnoreCase) AndAlso
+           Date.TryParse(k.Tekst, CultureInfo.GetCultureInfo("pl-PL"), DateTimeStyles.None, d) Then
+            k.Tekst = d.ToString("yyyy-MM-dd HH:mm:ss", Inv)
+        End If
     End Sub
 
     ' Wyrażenia listy SELECT najwyższego poziomu (bez aliasów AS).
@@ -310,5 +351,16 @@ Public Class BezWielkosci
     Inherits SqliteFunction
     Public Overrides Function Compare(a As String, b As String) As Integer
         Return String.Compare(a, b, StringComparison.OrdinalIgnoreCase)
+    End Function
+End Class
+
+' LIKE bez względu na wielkość liter także dla polskich liter (SQLite składa tylko ASCII); % i _ jak na SQL Server.
+<SqliteFunction(Name:="LIKE", Arguments:=2, FuncType:=FunctionType.Scalar)>
+Public Class Podobne
+    Inherits SqliteFunction
+    Public Overrides Function Invoke(args() As Object) As Object
+        If args(0) Is Nothing OrElse TypeOf args(0) Is DBNull OrElse args(1) Is Nothing OrElse TypeOf args(1) Is DBNull Then Return Nothing
+        Dim wzor = "^" & Regex.Escape(Convert.ToString(args(0), CultureInfo.InvariantCulture)).Replace("%", ".*").Replace("_", ".") & "$"
+        Return If(Regex.IsMatch(Convert.ToString(args(1), CultureInfo.InvariantCulture), wzor, RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant Or RegexOptions.Singleline), 1, 0)
     End Function
 End Class
