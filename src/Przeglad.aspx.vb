@@ -553,6 +553,7 @@ Public Class Przeglad
                     Session("Wprowadzanie_Dodaj_Kwartal") = Session("Przeglad_Kwartal")
                     Session("Wprowadzanie_Dodaj_Edycja_ID") = ID
                     Session("Wprowadzanie_Powod") = Nothing
+                    Session("Wprowadzanie_Dodaj_Typ_Powodu") = 0
                     Session("Wprowadzanie_Edycja") = True
 
                     Response.Redirect("~/Wprowadzanie.aspx")
@@ -587,6 +588,7 @@ Public Class Przeglad
                     Session("Wprowadzanie_Dodaj_Kwartal") = Session("Przeglad_Kwartal")
                     Session("Wprowadzanie_Dodaj_Edycja_ID") = ID
                     Session("Wprowadzanie_Powod") = Nothing
+                    Session("Wprowadzanie_Dodaj_Typ_Powodu") = 0
                     Session("Wprowadzanie_Edycja") = True
 
                     Response.Redirect("~/Wprowadzanie.aspx")
@@ -690,6 +692,7 @@ Public Class Przeglad
         Session("Wprowadzanie_Dodaj_CO") = "PPr"
         Session("Wprowadzanie_Dodaj_Rok") = Session("Przeglad_Rok")
         Session("Wprowadzanie_Dodaj_Kwartal") = Session("Przeglad_Kwartal")
+        Session("Wprowadzanie_Dodaj_Typ_Powodu") = 0
         Response.Redirect("~/Wprowadzanie.aspx")
 
     End Sub
@@ -700,6 +703,7 @@ Public Class Przeglad
         Session("Wprowadzanie_Dodaj_CO") = "PPo"
         Session("Wprowadzanie_Dodaj_Rok") = Session("Przeglad_Rok")
         Session("Wprowadzanie_Dodaj_Kwartal") = Session("Przeglad_Kwartal")
+        Session("Wprowadzanie_Dodaj_Typ_Powodu") = 0
         Response.Redirect("~/Wprowadzanie.aspx")
 
     End Sub

@@ -299,8 +299,9 @@ Public Class Wprowadzanie
                         ' Reasons with PPr_Salonow = -1 are always offered. Those with PPr_Salonow
                         ' = 1 drop out once a bonus entry (Pe_Typ = 1) for that reason exists in
                         ' the same month and year for any shop whose address starts with the
-                        ' region's address, so each is given at most once per region per month.
-                        where_powody = "((PPr_Salonow = -1) AND (PPr_Archiwalny = 0)) or ((PPr_Salonow = 1) AND (PPr_Archiwalny = 0) AND (NOT EXISTS (SELECT Pe_ID FROM JK_Pe WHERE (Pe_Typ = 1) AND (MONTH(Pe_Data) = " & Month(Session("Wprowadzanie_Dodaj_Data")) & ") AND (YEAR(Pe_Data) = " & Year(Session("Wprowadzanie_Dodaj_Data")) & ") AND (Pe_Powod = JK_PPr.PPr_ID)  AND (Pe_Salon LIKE N'" & Tekst(Session("Wprowadzanie_Region")) & "%')))) "
+                        ' region's address, so each is given at most once per region per month. The
+                        ' entry being edited doesn't count, so it keeps its own reason.
+                        where_powody = "((PPr_Salonow = -1) AND (PPr_Archiwalny = 0)) or ((PPr_Salonow = 1) AND (PPr_Archiwalny = 0) AND (NOT EXISTS (SELECT Pe_ID FROM JK_Pe WHERE (Pe_Typ = 1) AND (MONTH(Pe_Data) = " & Month(Session("Wprowadzanie_Dodaj_Data")) & ") AND (YEAR(Pe_Data) = " & Year(Session("Wprowadzanie_Dodaj_Data")) & ") AND (Pe_Powod = JK_PPr.PPr_ID)  AND (Pe_Salon LIKE N'" & Tekst(Session("Wprowadzanie_Region")) & "%')" & IIf(Session("Wprowadzanie_Edycja"), " AND (Pe_ID <> " & Liczba(Session("Wprowadzanie_Dodaj_Edycja_ID")) & ")", "") & "))) "
                         where_powody = "(" & where_powody & ")" & IIf(Session("Wprowadzanie_Dodaj_Typ_Powodu") = 0, "", " and PPr_Kiedy = '" & Tekst(RadioButtonList_Typ_Powodu.SelectedItem.Text) & "'")
 
                         DropDownList_Powod.DataSource = Tabela_Select("PPr_Opis, PPr_ID,   PPr_Powod + '   [' + cast(PPr_Wartosc as nvarchar(10)) + ' PKT]' as kod", "JK_PPr", where_powody, "PPr_Powod", "WWW")

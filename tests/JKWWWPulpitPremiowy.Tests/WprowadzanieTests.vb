@@ -1,3 +1,4 @@
+Imports System.Text.RegularExpressions
 Imports Xunit
 
 ' Job 5: recording and editing a bonus or a deduction (years 2033-2034; region PD of ADMIN).
@@ -61,6 +62,41 @@ Public Class WprowadzanieTests
         Assert.Equal(2, t.Rows.Count)
         Assert.True(CBool(t.Rows(0)("Pe_Archiwalny")))
         Assert.Equal({"False", "Nowe uzasadnienie", Dane.KRK, "12", "Sierpień 2033", pa.ToString()}, t.Rows(1).ItemArray.Select(Function(x) x.ToString()))
+    End Sub
+
+    <Fact>
+    Public Sub Edycja_wpisu_z_powodem_raz_w_miesiacu_regionu_zachowuje_powod_a_nowy_wpis_go_nie_dostaje()
+        Baza.Tabela("DELETE FROM JK_Pe WHERE YEAR(Pe_Data) = 2034 AND MONTH(Pe_Data) BETWEEN 4 AND 6")
+        Dim pr = Dane.PowodPPr("T10 Raz w regionie")
+        Baza.Tabela("UPDATE JK_PPr SET PPr_Salonow = 1 WHERE PPr_ID = " & pr)
+        Dane.Wpis(1, pr, "2034-05-06", 10, 12, "Raz w maju", Dane.KRK)
+        Dim p = Dane.Przeglad("admin", "Admin#2026", 2034, 2, "CheckBox_Pokaz_PPr")
+        p.Zdarzenie("ctl00$ContentPlaceHolder1$GridView_PPr", "E$0")
+        Assert.Equal(pr.ToString(), Dane.Wybrana(p.Html, "DropDownList_Powod"))
+        p.Kliknij("Button_Zapisz", "TextBox_Uzasadnienie", "Raz w maju, poprawione")
+        Dim t = Baza.Tabela("SELECT Pe_Archiwalny, Pe_Powod FROM JK_Pe WHERE YEAR(Pe_Data) = 2034 AND MONTH(Pe_Data) BETWEEN 4 AND 6 ORDER BY Pe_ID")
+        Assert.Equal({"True " & pr, "False " & pr}, t.Rows.Cast(Of Data.DataRow).Select(Function(r) r(0).ToString() & " " & r(1).ToString()))
+        p.Kliknij("Button_Dodaj_PPr")
+        p.Zdarzenie("TextBox_Data_Oceny", "", "TextBox_Data_Oceny", "2034-05-20")
+        Assert.DoesNotContain("value=""" & pr & """", Regex.Match(p.Html, "\$DropDownList_Powod"".*?</select>", RegexOptions.Singleline).Value)
+    End Sub
+
+    <Fact>
+    Public Sub Formularz_zaczyna_od_wszystkich_typow_powodow()
+        Baza.Tabela("DELETE FROM JK_Pe WHERE YEAR(Pe_Data) = 2034 AND MONTH(Pe_Data) BETWEEN 7 AND 9")
+        Dim pr = Dane.PowodPPr("T4 Obsługa klienta")
+        Baza.Tabela("UPDATE JK_PPr SET PPr_Kiedy = N'kwartalnie' WHERE PPr_ID = " & Dane.PowodPPr("T10 Kwartalny"))
+        Dane.Wpis(1, pr, "2034-08-05", 10, 12, "Miesięczny", Dane.KRK)
+        Dim p = Dane.Przeglad("admin", "Admin#2026", 2034, 3, "CheckBox_Pokaz_PPr", "CheckBox_Pokaz_PPo")
+        p.Kliknij("Button_Dodaj_PPr")
+        p.Zdarzenie("RadioButtonList_Typ_Powodu", "", "RadioButtonList_Typ_Powodu", "kwartalnie")
+        p.Kliknij("Button_Powrot")
+        p.Zdarzenie("ctl00$ContentPlaceHolder1$GridView_PPr", "E$0")
+        Assert.Equal(pr.ToString(), Dane.Wybrana(p.Html, "DropDownList_Powod"))
+        p.Kliknij("Button_Powrot")
+        p.Kliknij("Button_Dodaj_PPo")
+        Assert.Equal(Baza.Wartosc("SELECT COUNT(*) FROM JK_PPo WHERE PPo_Archiwalny = 0"),
+                     Regex.Matches(Regex.Match(p.Html, "\$DropDownList_Powod"".*?</select>", RegexOptions.Singleline).Value, "<option").Count)
     End Sub
 
     <Fact>
