@@ -254,7 +254,9 @@ Public Class Analizy2
                                          "WHERE     (Pr_Zatw = 0) AND (Pr_Odrzucone = 0) AND (Pr_Region = derivedtbl_1.Pe_Region) AND (Pr_Rok = derivedtbl_1.Rok) AND " &
                                                     " (Pr_Kwartal = derivedtbl_1.Miesiac)), 0) AS Kwota_NieZatw"
 
-            sql_tabela = "(SELECT     Pe_Osoba, Pe_Region, YEAR(Pe_Data) AS Rok, MONTH(Pe_Data) AS Miesiac, (SELECT     TOP (1) " & sql_Pr_Osoba &
+            ' One row per person, year, quarter and region; Miesiac carries the quarter 1 to 4, as
+            ' Pr_Kwartal stores it.
+            sql_tabela = "(SELECT     Pe_Osoba, Pe_Region, YEAR(Pe_Data) AS Rok, DATEPART(quarter, Pe_Data) AS Miesiac, (SELECT     TOP (1) " & sql_Pr_Osoba &
                          " AS Expr1 FROM " & My.Settings._Serwer_BazaFirmowa & ".CDN.Pracidx"
 
 
@@ -262,7 +264,7 @@ Public Class Analizy2
             sql_warunek = "(PRI_PraId = JK_Pe.Pe_Osoba)) AS Osoba FROM JK_Pe WHERE (Pe_Typ = 1 OR Pe_Typ = 2)  " _
                            & "AND (YEAR(Pe_Data) = " & Session("Analizy2_Dodaj_Rok") & ") AND (" &
                            IIf(False, "month(Pe_Data) = ", "month(Pe_Data) in (" & sql_MONTH_Pe_Data & "))") & " AND (Pe_Region LIKE '" & Sql_Tekst(Session("Analizy2_Region")) & "%') " _
-                           & "GROUP BY Pe_Osoba, YEAR(Pe_Data), MONTH(Pe_Data), Pe_Region) AS derivedtbl_1"
+                           & "GROUP BY Pe_Osoba, YEAR(Pe_Data), DATEPART(quarter, Pe_Data), Pe_Region) AS derivedtbl_1"
 
             Dim sql_sort As String = ("osoba")
             dt_Podstawowe = Tabela_Select(sqlcommand, sql_tabela, sql_warunek, sql_sort, "WWW")
@@ -287,7 +289,7 @@ Public Class Analizy2
             End If
 
             ' Index 1 means "selected people". The checkbox list is bound to dt_Podstawowe, one
-            ' item per person, year, month and region row. Saved IDs are matched against item
+            ' item per person, year, quarter and region row. Saved IDs are matched against item
             ' values after trimming.
             If Session("Analizy2_RadioButtonList_Osoby") = 1 Then
                 RadioButtonList_Osoby.SelectedIndex = 1
@@ -359,7 +361,7 @@ Public Class Analizy2
                                          "WHERE      (Pr_Region = derivedtbl_1.Pe_Region) AND (Pr_Rok = derivedtbl_1.Rok) AND (Pr_Kwartal = derivedtbl_1.Miesiac) AND " &
                                                   " (Pr_Osoba = derivedtbl_1.Pe_Osoba)), 0) AS Uwagi"
 
-            sql_tabela = "(SELECT     Pe_Osoba, Pe_Region, YEAR(Pe_Data) AS Rok, MONTH(Pe_Data) AS Miesiac, (SELECT     TOP (1) " & sql_Pr_Osoba & " AS Expr1 FROM " & My.Settings._Serwer_BazaFirmowa & ".CDN.Pracidx"
+            sql_tabela = "(SELECT     Pe_Osoba, Pe_Region, YEAR(Pe_Data) AS Rok, DATEPART(quarter, Pe_Data) AS Miesiac, (SELECT     TOP (1) " & sql_Pr_Osoba & " AS Expr1 FROM " & My.Settings._Serwer_BazaFirmowa & ".CDN.Pracidx"
 
             ' Person filter for the grid. A stored ID list limits rows to those people. An empty
             ' list in "selected people" mode adds 1=0, so the grid stays empty until a selection
@@ -367,7 +369,7 @@ Public Class Analizy2
             sql_warunek = "(PRI_PraId = JK_Pe.Pe_Osoba)) AS Osoba FROM JK_Pe WHERE (Pe_Typ = 1 OR Pe_Typ = 2) " & IIf(Session("Analizy2_CheckBoxList_Wybrane_Osoby").ToString.Trim <> "", " and Pe_Osoba in (" & Session("Analizy2_CheckBoxList_Wybrane_Osoby") & ") ", IIf(Session("Analizy2_RadioButtonList_Osoby") = 1, " and 1=0 ", "")) _
                  & " AND (YEAR(Pe_Data) = " & Session("Analizy2_Dodaj_Rok") & ") AND (" &
                 IIf(False, "month(Pe_Data) = ", "month(Pe_Data) in (" & sql_MONTH_Pe_Data & "))") & " AND (Pe_Region LIKE '" & Sql_Tekst(Session("Analizy2_Region")) & "%') " _
-                 & "GROUP BY Pe_Osoba, YEAR(Pe_Data), MONTH(Pe_Data), Pe_Region) AS derivedtbl_1"
+                 & "GROUP BY Pe_Osoba, YEAR(Pe_Data), DATEPART(quarter, Pe_Data), Pe_Region) AS derivedtbl_1"
             sql_sort = "osoba"
             Dim dt As DataTable = Tabela_Select(sqlcommand, sql_tabela, sql_warunek, sql_sort, "WWW")
 

@@ -1,8 +1,8 @@
 ' Zastępczy SQL Server dla projektu JK_WWW_Pulpit_Premiowy (TDS nad SQLite). Ten plik: tłumaczenie tylko tego
 ' T-SQL, który wysyła program, na SQLite: TOP (n) -> LIMIT n, ISNULL -> IFNULL, + -> ||, N'..', [nazwy],
 ' <katalog>.CDN.<tabela> / CDN.<tabela>.<kolumna> / dbo. -> bez przedrostków (jedna baza SQLite), CONVERT, CAST,
-' YEAR, MONTH, FORMAT(data, 'yyyy-MM[-dd]'), GETDATE(), @@IDENTITY, IF OBJECT_ID(..) IS NULL, EXEC(N'..'),
-' CREATE TABLE z IDENTITY i kolumnami tekstowymi COLLATE NOCASE.
+' YEAR, MONTH, DATEPART(quarter, ..), FORMAT(data, 'yyyy-MM[-dd]'), GETDATE(), @@IDENTITY, IF OBJECT_ID(..) IS NULL,
+' EXEC(N'..'), CREATE TABLE z IDENTITY i kolumnami tekstowymi COLLATE NOCASE.
 Imports System.Globalization
 Imports System.Text
 Imports System.Text.RegularExpressions
@@ -175,6 +175,9 @@ Public Module Tlumacz
             Case "YEAR" : Return "CAST(strftime('%Y', " & a(0) & ") AS INTEGER)"
             Case "MONTH" : Return "CAST(strftime('%m', " & a(0) & ") AS INTEGER)"
             Case "DAY" : Return "CAST(strftime('%d', " & a(0) & ") AS INTEGER)"
+            Case "DATEPART"
+                If a(0).Trim().Equals("quarter", StringComparison.OrdinalIgnoreCase) Then Return "((CAST(strftime('%m', " & a(1) & ") AS INTEGER) + 2) / 3)"
+                Return oryg & "(" & String.Join(", ", a) & ")"
             Case "FORMAT"
                 Dim f = a(1).Trim().Trim("'"c).Replace("yyyy", "%Y").Replace("MM", "%m").Replace("dd", "%d").Replace("HH", "%H").Replace("mm", "%M").Replace("ss", "%S")
                 Return "strftime('" & f & "', " & a(0) & ")"

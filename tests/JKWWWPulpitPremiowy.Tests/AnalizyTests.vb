@@ -116,6 +116,20 @@ Public Class AnalizyTests
     End Sub
 
     <Fact>
+    Public Sub Premie_w_drugim_kwartale_pokazuja_osobe_raz_i_zapisana_kwote_z_powrotem()
+        Wyczysc(2042)
+        Wpis(1, "2042-04-10", 10, 6, PN, SZC) : Wpis(1, "2042-05-11", 15, 6, PN, SZC)
+        Dim p = Otworz("Button_Premie", 2042)
+        p.Zdarzenie("DropDownList_Kwartal", "", "DropDownList_Kwartal", "2")
+        Assert.Single(Regex.Matches(p.Html, ">P006</span>"))
+        Dim w = Wiersz(p, "P006")
+        p.Kliknij("Button_Zapisz_Zasilenie", w & "TextBox1", "77", w & "TextBox2", "sześć", w & "CheckBox1", "on")
+        Assert.Equal("2|77", String.Join("|", Baza.Tabela("SELECT Pr_Kwartal, Pr_Kwota FROM JK_Pr WHERE Pr_Rok = 2042").Rows(0).ItemArray.Select(Function(v) CDec(v).ToString("0"))))
+        Assert.Matches("value=""77.00"" name=""[^""]*" & Regex.Escape(Wiersz(p, "P006")) & "TextBox1""", p.Html)
+        Assert.Equal("77", p.Tekst("Label_B_wykozystany").Trim())
+    End Sub
+
+    <Fact>
     Public Sub Premie_przy_pierwszym_wejsciu_licza_kwartal_z_przegladu()
         Wyczysc(2043)
         Wpis(1, "2043-05-10", 10, 4, PN, GDA) : Wpis(2, "2043-05-20", 70, 5, PN, GDA)
