@@ -180,7 +180,7 @@ Public Module Baza
                     poz += 1
                 ElseIf gl = 1 AndAlso Not wartosci AndAlso k.Rodzaj <= 1 Then
                     kolumny.Add(k.Tekst)
-                ElseIf gl = 1 AndAlso k.Rodzaj = 2 AndAlso poz < kolumny.Count AndAlso (t(i - 1).Jest("(") OrElse t(i - 1).Jest(",")) AndAlso
+                ElseIf gl = 1 AndAlso wartosci AndAlso k.Rodzaj = 2 AndAlso poz < kolumny.Count AndAlso (t(i - 1).Jest("(") OrElse t(i - 1).Jest(",")) AndAlso
                        i + 1 < t.Count AndAlso (t(i + 1).Jest(")") OrElse t(i + 1).Jest(",")) Then
                     DataWNapisie(kolumny(poz), k)
                 End If
