@@ -4,6 +4,7 @@ Imports System.IO
 Module GenerujDokumenty
     Public writeFileLOG as TextWriter
     Public _GarlaTo_WS_Optima as Object
+    Private ReadOnly writeFileLOG_Zamek As New Object ' jeden wpis naraz: żądania dzielą writeFileLOG i plik dnia
     
     Sub _writeFileLOG(ByVal _par As String, form As Object)
 
@@ -32,11 +33,13 @@ Module GenerujDokumenty
             
         ' One append-mode file per local day; LOG_Path is joined with no separator, so it must end
         ' with one.
-        writeFileLOG = New StreamWriter((My.Settings.LOG_Path & Format(Now, "yyyy_MM_dd") & ".log").ToString, True)
-        writeFileLOG.WriteLine("")
-        writeFileLOG.WriteLine(web_IP_Addr & " ; " & Format(Now, "yyyy-MM-dd HH:mm:ss:fff") & " ; " & _par )
-        writeFileLOG.Flush()
-        writeFileLOG.Close()
+        SyncLock writeFileLOG_Zamek
+            writeFileLOG = New StreamWriter((My.Settings.LOG_Path & Format(Now, "yyyy_MM_dd") & ".log").ToString, True)
+            writeFileLOG.WriteLine("")
+            writeFileLOG.WriteLine(web_IP_Addr & " ; " & Format(Now, "yyyy-MM-dd HH:mm:ss:fff") & " ; " & _par )
+            writeFileLOG.Flush()
+            writeFileLOG.Close()
+        End SyncLock
 
     End Sub
 

@@ -83,7 +83,7 @@ Public Class Logowanie
                     Session("Przeglad_Load") = True
 
                     If dw.Rows(0).Item("Haslo").ToString.Trim.Length < 40 Then
-                        Tabela_WykonajPolecenie("UPDATE JK_Operatorzy set Haslo = N'" & JK_KR_SHA1(TextBox_Haslo_Logowanie.Text) & "' where ID = " & Session("Użytkownik_ID"), "WWW")
+                        Tabela_WykonajPolecenie("UPDATE JK_Operatorzy set Haslo = N'" & JK_KR_SHA1(TextBox_Haslo_Logowanie.Text.Trim) & "' where ID = " & Session("Użytkownik_ID"), "WWW")
                     End If
 
                     Response.Redirect("~/Przeglad.aspx")

@@ -5,9 +5,7 @@ Imports System.Text
 
 Module Module1
 
-    Public Connection_BazaWWW As SqlConnection
-    Public Connection_BazaFirmowa As SqlConnection
-    Public Connection_BazaKNF As SqlConnection
+    ' Każde polecenie bierze własne połączenie z puli (z tych parametrów) i je zamyka: żądania nie dzielą połączeń.
     Private conStr_BazaWWW As String = ""
     Private conStr_BazaFirmowa As String = ""
     Private conStr_BazaKNF As String = ""
@@ -21,8 +19,9 @@ Module Module1
 
             conStr_BazaWWW = "Data Source=" & My.Settings._Serwer & ";Initial Catalog=" & My.Settings._Serwer_BazaWWW & ";" & IIf(CBool(My.Settings._Serwer_Integrated_Security), "Integrated Security=True", "user id=" & My.Settings._Serwer_User & ";password=" & My.Settings._Serwer_Haslo).ToString()
 
-            Connection_BazaWWW = New SqlConnection(conStr_BazaWWW)
-            Connection_BazaWWW.Open()
+            Using Polaczenie As New SqlConnection(conStr_BazaWWW)
+                Polaczenie.Open()
+            End Using
 
         Catch ex As Exception
             _writeFileLOG("BŁĄD => Ustal_PolaczeniaWWW (" & ex.Message & ")", _GarlaTo_WS_Optima)
@@ -36,8 +35,9 @@ Module Module1
 
             conStr_BazaFirmowa = "Data Source=" & My.Settings._Serwer & ";Initial Catalog=" & My.Settings._Serwer_BazaFirmowa & ";" & IIf(CBool(My.Settings._Serwer_Integrated_Security), "Integrated Security=True", "user id=" & My.Settings._Serwer_User & ";password=" & My.Settings._Serwer_Haslo).ToString()
 
-            Connection_BazaFirmowa = New SqlConnection(conStr_BazaFirmowa)
-            Connection_BazaFirmowa.Open()
+            Using Polaczenie As New SqlConnection(conStr_BazaFirmowa)
+                Polaczenie.Open()
+            End Using
 
         Catch ex As Exception
             _writeFileLOG("BŁĄD => Ustal_PolaczeniaFirmowa (" & ex.Message & ")", _GarlaTo_WS_Optima)
@@ -51,8 +51,9 @@ Module Module1
 
             conStr_BazaKNF = "Data Source=" & My.Settings._Serwer & ";Initial Catalog=" & My.Settings._Serwer_Baza_KNF & ";" & IIf(CBool(My.Settings._Serwer_Integrated_Security), "Integrated Security=True", "user id=" & My.Settings._Serwer_User & ";password=" & My.Settings._Serwer_Haslo).ToString()
 
-            Connection_BazaKNF = New SqlConnection(conStr_BazaKNF)
-            Connection_BazaKNF.Open()
+            Using Polaczenie As New SqlConnection(conStr_BazaKNF)
+                Polaczenie.Open()
+            End Using
 
         Catch ex As Exception
             _writeFileLOG("BŁĄD => Ustal_PolaczeniaKNF (" & ex.Message & ")", _GarlaTo_WS_Optima)
@@ -74,9 +75,9 @@ Module Module1
             Dim DA As New SqlDataAdapter
 
             Select Case _Connection_Baza.ToUpper
-                Case "WWW" : DA = New SqlDataAdapter(Tekst_SQL, Connection_BazaWWW)
-                Case "FIRMA" : DA = New SqlDataAdapter(Tekst_SQL, Connection_BazaFirmowa)
-                Case "KNF" : DA = New SqlDataAdapter(Tekst_SQL, Connection_BazaKNF)
+                Case "WWW" : DA = New SqlDataAdapter(Tekst_SQL, conStr_BazaWWW)
+                Case "FIRMA" : DA = New SqlDataAdapter(Tekst_SQL, conStr_BazaFirmowa)
+                Case "KNF" : DA = New SqlDataAdapter(Tekst_SQL, conStr_BazaKNF)
             End Select
 
             Dim temp_table As New DataTable()
@@ -103,12 +104,15 @@ Module Module1
             Dim Komenda As New SqlCommand
 
             Select Case _Connection_Baza.ToUpper
-                Case "WWW" : Komenda = New SqlCommand(TekstPolecenia, Connection_BazaWWW)
-                Case "FIRMA" : Komenda = New SqlCommand(TekstPolecenia, Connection_BazaFirmowa)
-                Case "KNF" : Komenda = New SqlCommand(TekstPolecenia, Connection_BazaKNF)
+                Case "WWW" : Komenda = New SqlCommand(TekstPolecenia, New SqlConnection(conStr_BazaWWW))
+                Case "FIRMA" : Komenda = New SqlCommand(TekstPolecenia, New SqlConnection(conStr_BazaFirmowa))
+                Case "KNF" : Komenda = New SqlCommand(TekstPolecenia, New SqlConnection(conStr_BazaKNF))
             End Select
 
-            Tabela_Insert = CInt(Komenda.ExecuteScalar)
+            Using Polaczenie As SqlConnection = Komenda.Connection
+                Polaczenie.Open()
+                Tabela_Insert = CInt(Komenda.ExecuteScalar)
+            End Using
 
         Catch ex As Exception
             _writeFileLOG("BŁĄD => Tabela_Insert (" & ex.Message & ")", _GarlaTo_WS_Optima)
@@ -123,12 +127,15 @@ Module Module1
             Dim Komenda As New SqlCommand
 
             Select Case _Connection_Baza.ToUpper
-                Case "WWW" : Komenda = New SqlCommand(TekstPolecenia, Connection_BazaWWW)
-                Case "FIRMA" : Komenda = New SqlCommand(TekstPolecenia, Connection_BazaFirmowa)
-                Case "KNF" : Komenda = New SqlCommand(TekstPolecenia, Connection_BazaKNF)
+                Case "WWW" : Komenda = New SqlCommand(TekstPolecenia, New SqlConnection(conStr_BazaWWW))
+                Case "FIRMA" : Komenda = New SqlCommand(TekstPolecenia, New SqlConnection(conStr_BazaFirmowa))
+                Case "KNF" : Komenda = New SqlCommand(TekstPolecenia, New SqlConnection(conStr_BazaKNF))
             End Select
 
-            Tabela_WykonajPolecenie = Komenda.ExecuteNonQuery
+            Using Polaczenie As SqlConnection = Komenda.Connection
+                Polaczenie.Open()
+                Tabela_WykonajPolecenie = Komenda.ExecuteNonQuery
+            End Using
 
         Catch ex As Exception
             Tabela_WykonajPolecenie = 0
@@ -146,9 +153,9 @@ Module Module1
             Dim DA As New SqlDataAdapter
 
             Select Case _Connection_Baza.ToUpper
-                Case "WWW" : DA = New SqlDataAdapter(TekstPolecenia, Connection_BazaWWW)
-                Case "FIRMA" : DA = New SqlDataAdapter(TekstPolecenia, Connection_BazaFirmowa)
-                Case "KNF" : DA = New SqlDataAdapter(TekstPolecenia, Connection_BazaKNF)
+                Case "WWW" : DA = New SqlDataAdapter(TekstPolecenia, conStr_BazaWWW)
+                Case "FIRMA" : DA = New SqlDataAdapter(TekstPolecenia, conStr_BazaFirmowa)
+                Case "KNF" : DA = New SqlDataAdapter(TekstPolecenia, conStr_BazaKNF)
             End Select
 
             Dim temp_table As New DataTable()

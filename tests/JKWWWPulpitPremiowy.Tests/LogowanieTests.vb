@@ -26,17 +26,32 @@ Public Class LogowanieTests
         Assert.EndsWith("/Logowanie.aspx", p.Url)
     End Sub
 
-    <Fact>
-    Public Sub Haslo_w_starej_postaci_wpuszcza_i_zostaje_zapisane_jako_SHA1()
+    ' Spaces around the password typed at the first sign-in are not part of the SHA1 written.
+    <Theory>
+    <InlineData("Stare#123")>
+    <InlineData(" Stare#123 ")>
+    Public Sub Haslo_w_starej_postaci_wpuszcza_i_zostaje_zapisane_jako_SHA1(wpisane As String)
         Baza.Tabela("UPDATE JK_Operatorzy SET Haslo = N'975&lxfxV' WHERE Operator = N'KIEROWNIK'")
         Dim p As New Przegladarka()
-        p.Zaloguj("kierownik", "Stare#123")
+        p.Zaloguj("kierownik", wpisane)
         Assert.EndsWith("/Przeglad.aspx", p.Url)
         Dim sha1 = BitConverter.ToString(Security.Cryptography.SHA1.Create().ComputeHash(Text.Encoding.UTF8.GetBytes("Stare#123"))).Replace("-", "")
         Assert.Equal(sha1, Baza.Wartosc("SELECT Haslo FROM JK_Operatorzy WHERE Operator = N'KIEROWNIK'"))
         p.Kliknij("Button_WYLOGUJ")
         p.Zaloguj("kierownik", "Stare#123")
         Assert.EndsWith("/Przeglad.aspx", p.Url)
+    End Sub
+
+    ' Requests at the same time used to share one connection per database and failed each other.
+    <Fact>
+    Public Sub Dwaj_uzytkownicy_loguja_sie_naraz()
+        Dim strony = Enumerable.Range(0, 40).AsParallel().WithDegreeOfParallelism(4).Select(
+            Function(i)
+                Dim p As New Przegladarka()
+                p.Zaloguj(If(i Mod 2 = 0, "ADMIN", "KIEROWNIK"), If(i Mod 2 = 0, "Admin#2026", "Stare#123"))
+                Return p.Url
+            End Function).ToList()
+        Assert.All(strony, Sub(u) Assert.EndsWith("/Przeglad.aspx", u))
     End Sub
 
     <Fact>
