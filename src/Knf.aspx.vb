@@ -145,7 +145,7 @@ Public Class Knf
 
             Session("Knf_Load") = False
         End If
-        CheckBox_Pokaz_Salony.Focus()
+        If Not Me.Panel_PPo_Dodaj.Visible And Not Me.Panel_PPr_Dodaj.Visible Then CheckBox_Pokaz_Salony.Focus()
 
     End Sub
     Private Sub Wczytaj_Blokowanie_PPo()
@@ -284,7 +284,7 @@ Public Class Knf
         Me.GridView_PPr.DataSource = pom_datatable
         Me.GridView_PPr.DataBind()
 
-        Me.GridView_PPr.Columns(Me.GridView_PPr.Columns.Count - 2).Visible = False
+        If Session("Button_Kierownik") Then Me.GridView_PPr.Columns(Me.GridView_PPr.Columns.Count - 2).Visible = False
 
 
     End Sub
@@ -358,7 +358,7 @@ Public Class Knf
         Me.GridView_PPo.DataSource = pom_datatable
         Me.GridView_PPo.DataBind()
 
-        Me.GridView_PPo.Columns(Me.GridView_PPo.Columns.Count - 2).Visible = False
+        If Session("Button_Kierownik") Then Me.GridView_PPo.Columns(Me.GridView_PPo.Columns.Count - 2).Visible = False
 
 
     End Sub
@@ -439,7 +439,7 @@ Public Class Knf
         Me.GridView1.DataSource = pom_datatable
         Me.GridView1.DataBind()
 
-        Me.GridView1.Columns(Me.GridView1.Columns.Count - 2).Visible = False
+        If Session("Button_Kierownik") Then Me.GridView1.Columns(Me.GridView1.Columns.Count - 2).Visible = False
 
 
     End Sub

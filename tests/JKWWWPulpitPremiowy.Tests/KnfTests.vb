@@ -138,6 +138,24 @@ Public Class KnfTests
         End Try
     End Sub
 
+    ' A user who is no manager gets no columns; hiding the ID column used to fail on the empty list.
+    <Fact>
+    Public Sub Uzytkownik_bez_uprawnien_kierownika_otwiera_listy_bez_bledu()
+        Dim login = "T35_" & Guid.NewGuid().ToString("N").Substring(0, 8).ToUpper()
+        Dim sha1 = BitConverter.ToString(System.Security.Cryptography.SHA1.Create().ComputeHash(Text.Encoding.UTF8.GetBytes("Start#2035"))).Replace("-", "")
+        Baza.Tabela("INSERT INTO JK_Operatorzy (Aplikacja, Operator, Haslo, Param_1, Param_9, ParamT_1, ParamT_4, ParamT_8) VALUES " &
+                    "(N'JK_WWW_Pulpit_Premiowy', N'" & login & "', N'" & sha1 & "', 0, 0, '1', N'[P005] Lewandowski Piotr', '5')")
+        Dim p As New Przegladarka()
+        p.Zaloguj(login, "Start#2035")
+        p.Otworz("Knf.aspx")
+        For Each pokaz In {"CheckBox_Pokaz_Premie", "CheckBox_Pokaz_Potracenia", "CheckBox_Pokaz_Userow"}
+            p.Zdarzenie(pokaz, "", pokaz, "on")
+        Next
+        Assert.EndsWith("/Knf.aspx", p.Url)
+        Assert.DoesNotContain(">ID<", p.Html)
+        Baza.Tabela("UPDATE JK_Operatorzy SET Param_1 = 1 WHERE Operator = N'" & login & "'")
+    End Sub
+
     ' Signs in as ADMIN and opens Knf.aspx with one "Pokaż" box ticked.
     Private Shared Function Knf(pokaz As String) As Przegladarka
         Dim p As New Przegladarka()
