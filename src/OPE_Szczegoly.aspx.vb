@@ -85,13 +85,13 @@ Public Class OPE_Szczegoly
                     Session("OPE_Szczegoly_Typ") = DT_Opt.Rows(0).Item("ParamT_1")
                     CheckBox_Eksport_OPT.Checked = IIf(IsDBNull(DT_Opt.Rows(0).Item("Param_9")), False, DT_Opt.Rows(0).Item("Param_9"))
                     Session("Button_Eksport_OPT") = IIf(IsDBNull(DT_Opt.Rows(0).Item("Param_9")), False, DT_Opt.Rows(0).Item("Param_9"))
-                    ListBox1.SelectedValue = DT_Opt.Rows(0).Item("ParamT_8")
+                    ListBox1.SelectedIndex = ListBox1.Items.IndexOf(ListBox1.Items.FindByValue(DT_Opt.Rows(0).Item("ParamT_8") & ""))
 
                     If DT_Opt.Rows(0).Item("ParamT_1") > 1 And Session("Button_Kontrolny") = False Then
                         Panel2.Visible = True
                         GridView2.AutoGenerateColumns = True
                         GridView2.DataSource = Tabela_Select("PRE_Kod as [Kod w Optimie], RTRIM(CDN.PracEtaty.PRE_Nazwisko) + ' ' + RTRIM(CDN.PracEtaty.PRE_Imie1) as [Oceniany]", "CDN.CentraKierownicy INNER JOIN CDN.Centra ON CDN.CentraKierownicy.CNK_CntId = CDN.Centra.CNT_CntId INNER JOIN CDN.PracEtaty ON CDN.Centra.CNT_CntId = CDN.PracEtaty.PRE_CntId", _
-                                                             "(CDN.CentraKierownicy.CNK_PraId = " & Session("OPE_Szczegoly_OSO_ID") & ") AND (CDN.PracEtaty.PRE_PraId <> " & Session("OPE_Szczegoly_OSO_ID") & ")", "RTRIM(CDN.PracEtaty.PRE_Nazwisko) + ' ' + RTRIM(CDN.PracEtaty.PRE_Imie1)", "FIRMA")
+                                                             "(CDN.CentraKierownicy.CNK_PraId = " & Val(DT_Opt.Rows(0).Item("ParamT_8") & "") & ") AND (CDN.PracEtaty.PRE_PraId <> " & Val(DT_Opt.Rows(0).Item("ParamT_8") & "") & ")", "RTRIM(CDN.PracEtaty.PRE_Nazwisko) + ' ' + RTRIM(CDN.PracEtaty.PRE_Imie1)", "FIRMA")
                         GridView2.DataBind()
                     Else
                         Panel2.Visible = False
@@ -184,6 +184,11 @@ Public Class OPE_Szczegoly
                                              IIf(CheckBox2.Checked = True, 1, 0) & ", N'" & ListBox1.SelectedValue.ToString.Trim.Replace("'", "''") & "'," & IIf(CheckBox_Eksport_OPT.Checked = True, 1, 0) & ")", "ID", "JK_Operatorzy", "WWW")
 
             Else
+                ' Test unikalności loginu: ten sam login może mieć tylko edytowany użytkownik
+                If Tabela_Select("ID", "JK_Operatorzy", "UPPER(Operator)='" & TextBox_Login.Text.Trim.ToUpper.Replace("'", "''") & "'", "", "WWW").Select("ID <> " & Session("OPE_Szczegoly_OSO_ID")).Length > 0 Then
+                    CustomValidator1.IsValid = False
+                    Exit Sub
+                End If
                 ' Aktualizacja
                 Tabela_WykonajPolecenie("UPDATE JK_Operatorzy " & _
                                        "set Operator = N'" & TextBox_Login.Text.Trim.Replace("'", "''") & "' " & _

@@ -58,8 +58,12 @@ Public Class OPE_SzczegolyTests
 
         p.Zdarzenie("ctl00$ContentPlaceHolder1$GridView1", "E$" & KnfTests.Wiersz(p, "GridView1", login))
         Assert.Equal(login, p.Tekst("Label1"))
+        ' A login that another user has is refused on editing too.
+        p.Kliknij("Button_Zapisz", "TextBox_Login", "admin")
+        Assert.Equal("Taki login już istnieje!", p.Tekst("CustomValidator1"))
+        Assert.NotNull(Baza.Wartosc("SELECT ID FROM JK_Operatorzy WHERE Operator = N'" & login & "'"))
         p.Zdarzenie("RadioButtonList1", "", "RadioButtonList1", "Kontrolny")
-        p.Kliknij("Button_Zapisz", "ListBox1", "8")
+        p.Kliknij("Button_Zapisz", "TextBox_Login", login, "ListBox1", "8")
         p.Zdarzenie("RadioButtonList1", "", "RadioButtonList1", "Kontrolny")
         Assert.Contains(KnfTests.Wiersze(p, "GridView1"), Function(w) w.Contains(login) AndAlso w.Contains("[P008] Woźniak Katarzyna"))
 
@@ -81,6 +85,19 @@ Public Class OPE_SzczegolyTests
         p.Kliknij("Button_Zapisz", "TextBox_Login", login, "TextBox_Haslo", "", "ListBox1", "7")
         Assert.Equal("Podaj hasło!", p.Tekst("CustomValidator3"))
         Assert.Null(Baza.Wartosc("SELECT ID FROM JK_Operatorzy WHERE Operator = N'" & login & "'"))
+    End Sub
+
+    ' A manager's subordinates are those of the shops of his employee (ParamT_8), not of his operator ID.
+    <Fact>
+    Public Sub Profil_kierownika_pokazuje_pracownikow_jego_salonow()
+        Dim login = NowyLogin()
+        Dodaj(Admin(), login, "Start#2035", "2")
+        Dim p As New Przegladarka()
+        p.Zaloguj(login, "Start#2035")
+        p.Kliknij("Button_Profil")
+        Dim podwladni = KnfTests.Wiersze(p, "GridView2").Skip(1).Select(Function(w) w(0)).ToList()
+        Assert.Equal({"P003", "P004", "P005", "P006", "P007", "P008", "P009"}, podwladni.OrderBy(Function(k) k))
+        Baza.Tabela("UPDATE JK_Operatorzy SET Param_1 = 1 WHERE Operator = N'" & login & "'")
     End Sub
 
     Private Shared Function NowyLogin() As String
