@@ -214,9 +214,8 @@ Public Class Eksport_OPT
                 End Try
 
 
-                ' The result reflects only the last employee processed, because the status is
-                ' reset for each one. A region with no employees, or whose last employee is
-                ' skipped, still returns "wykonano". Pr_Wys is set only on that result.
+                ' The result is "wykonano" only when no employee failed or was skipped. Pr_Wys is
+                ' set only on that result.
                 If Eksportuj_Do_Optimy_PPr(pom_Region, pom_RokMiesiac, -1) = "wykonano" Then
                     pom_SQL = "update JK_Pr set Pr_Wys = 1  where Pr_Region = N'" & SQL_Tekst(pom_Region) & "'" & " and Pr_Rok = " & SQL_Liczba(Mid(pom_RokMiesiac, 1, 4)) & " and Pr_Kwartal = " & SQL_Liczba(Mid(pom_RokMiesiac, 8, 2))
                     Tabela_WykonajPolecenie(pom_SQL, "WWW")
@@ -281,13 +280,14 @@ Public Class Eksport_OPT
         Select Case e.CommandName
             Case "E" ' --- wyeksportuj do OPT ---------------------------------------------------------------
                 If col_id.Trim = "" Then
-                    ' Both JK_Pbo flags are written before the export runs, and they are kept
-                    ' whatever the export logs. The new row's ID comes from Tabela_Insert.
-                    col_id = Tabela_Insert("insert into JK_Pbo (Pbo_Region, Pbo_Salon, Pbo_Rok, Pbo_Miesiac, Pbo_Typ, Pbo_Blokada, Pbo_Eksport) values (N'" & SQL_Tekst(pom_Region) & "',N'" & SQL_Tekst(pom_Salon) & "'," & SQL_Liczba(Mid(pom_RokMiesiac, 1, 4)) & "," & SQL_Liczba(Mid(pom_RokMiesiac, 6, 2)) & ",1,1,1)", "Pbo_ID", "JK_Pbo", "WWW")
-                    Eksportuj_Do_Optimy_PPo(pom_Region, pom_Salon, pom_RokMiesiac, col_id)
+                    ' The lock is written before the export runs; Pbo_Eksport only when the export
+                    ' reports "wykonano". The new row's ID comes from Tabela_Insert.
+                    col_id = Tabela_Insert("insert into JK_Pbo (Pbo_Region, Pbo_Salon, Pbo_Rok, Pbo_Miesiac, Pbo_Typ, Pbo_Blokada, Pbo_Eksport) values (N'" & SQL_Tekst(pom_Region) & "',N'" & SQL_Tekst(pom_Salon) & "'," & SQL_Liczba(Mid(pom_RokMiesiac, 1, 4)) & "," & SQL_Liczba(Mid(pom_RokMiesiac, 6, 2)) & ",1,1,0)", "Pbo_ID", "JK_Pbo", "WWW")
                 Else
-                    Tabela_WykonajPolecenie("update JK_Pbo set Pbo_Blokada = 1, Pbo_Eksport = 1  where Pbo_ID = " & SQL_Liczba(col_id), "WWW")
-                    Eksportuj_Do_Optimy_PPo(pom_Region, pom_Salon, pom_RokMiesiac, col_id)
+                    Tabela_WykonajPolecenie("update JK_Pbo set Pbo_Blokada = 1 where Pbo_ID = " & SQL_Liczba(col_id), "WWW")
+                End If
+                If Eksportuj_Do_Optimy_PPo(pom_Region, pom_Salon, pom_RokMiesiac, col_id) = "wykonano" Then
+                    Tabela_WykonajPolecenie("update JK_Pbo set Pbo_Eksport = 1 where Pbo_ID = " & SQL_Liczba(col_id), "WWW")
                 End If
 
                 Response.Redirect("~/Eksport_OPT.aspx")
@@ -365,10 +365,12 @@ Public Class Eksport_OPT
 
     ''' <summary>
     ''' Writes one CDN.Dodatki row and one CDN.DodatkiHist row per employee listed in JK_Pe with
-    ''' Pe_Typ = 2 for this region, store and month, skipping archived rows. The allowance type must
-    ''' exist in CDN.TypWyplata under the name PPo, and the first match is used.
+    ''' Pe_Typ = 2 for this region, store and month, skipping archived rows and employees whose
+    ''' allowance for the month was written by an earlier export. The allowance type must exist in
+    ''' CDN.TypWyplata under the name PPo, and the first match is used. Returns "wykonano" only when
+    ''' no employee failed or was skipped for want of an employee record.
     ''' </summary>
-    Private Sub Eksportuj_Do_Optimy_PPo(pom_Region As String, pom_Salon As String, pom_RokMiesiac As String, col_id As String)
+    Private Function Eksportuj_Do_Optimy_PPo(pom_Region As String, pom_Salon As String, pom_RokMiesiac As String, col_id As String) As String
         Dim row_Select As DataRow
         Dim Tabela_Select_Pe, Tabela_Select_Dodatki, Tabela_Select_Pracownik, Tabela_Select_PPo As DataTable
         Dim rok_m_d As Date
@@ -390,14 +392,14 @@ Public Class Eksport_OPT
         Tabela_Select_Pe = Tabela_Select("*", "JK_Pe", " (Pe_Typ = 2) and Pe_Region = '" & SQL_Tekst(pom_Region) & "' and Pe_Salon = '" & SQL_Tekst(pom_Salon) & "' and format(Pe_Data,'yyyy-MM') = '" & SQL_Tekst(pom_RokMiesiac) & "' and (Pe_Archiwalny = 0 OR Pe_Archiwalny IS NULL)", "", "WWW")
         ' --- pobieranie wlaściwego dodatku - PPo
         Tabela_Select_PPo = Tabela_Select("TWP_TwpId, TWP_Nazwa", "CDN.TypWyplata", "TWP_Nazwa='PPo'", "", "FIRMA")
+        ' --- dodatki zapisane przed tym eksportem (te, które zapisze ta pętla, nie liczą się jako istniejące)
+        Dim dod_id_przed As Integer = Tabela_Select("ISNULL(MAX(DOD_DodId), 0) AS ostatni", "CDN.Dodatki", "", "", "FIRMA").Rows(0)("ostatni")
 
         ' ----- sprawdzenie czy jest utworzony 
         If Tabela_Select_PPo.Rows.Count > 0 Then
 
             ' --- pętla dla każdego pracownika
             For Each row_Select In Tabela_Select_Pe.Rows
-                Status_Eksportu = "wykonano"
-
 
                 ' --- pobieranie id pracownika z pomocniczej_tabeli
                 Tabela_Select_Pracownik = Tabela_Select("PRE_PraId as PRE_PraId, RTRIM(PRE_Nazwisko) + ' ' + RTRIM(PRE_Imie1) AS pre_Nazwisko_imie", "CDN.PracEtaty", "PRE_PraId = " & row_Select("Pe_Osoba"), "", "FIRMA")
@@ -415,7 +417,11 @@ Public Class Eksport_OPT
                     rok_m_d = rok_m_d.AddMonths(1).AddDays(-1)
                     pom_Str = Format(rok_m_d, "yyyy-MM-dd")
 
-                    Tabela_Select_Dodatki = Tabela_Select("*", "CDN.Dodatki INNER JOIN CDN.DodatkiHist ON CDN.Dodatki.DOD_DodId = CDN.DodatkiHist.DOH_DodId", "(CDN.Dodatki.DOD_PraId =" & Tabela_Select_Pracownik.Rows(0)("PRE_PraId") & ") AND (CDN.Dodatki.DOD_Nazwa = '" & Tabela_Select_PPo.Rows(0)("TWP_Nazwa") & "') AND (CDN.DodatkiHist.DOH_WaznyOd = CONVERT(DATETIME, '" & SQL_Tekst(pom_RokMiesiac) & "-01 00:00:00', 102)) AND (CDN.DodatkiHist.DOH_WaznyDo = CONVERT(DATETIME, '" & pom_Str & " 00:00:00', 102))", "", "FIRMA")
+                    Tabela_Select_Dodatki = Tabela_Select("*", "CDN.Dodatki INNER JOIN CDN.DodatkiHist ON CDN.Dodatki.DOD_DodId = CDN.DodatkiHist.DOH_DodId", "(CDN.Dodatki.DOD_PraId =" & Tabela_Select_Pracownik.Rows(0)("PRE_PraId") & ") AND (CDN.Dodatki.DOD_Nazwa = '" & Tabela_Select_PPo.Rows(0)("TWP_Nazwa") & "') AND (CDN.DodatkiHist.DOH_WaznyOd = CONVERT(DATETIME, '" & SQL_Tekst(pom_RokMiesiac) & "-01 00:00:00', 102)) AND (CDN.DodatkiHist.DOH_WaznyDo = CONVERT(DATETIME, '" & pom_Str & " 00:00:00', 102)) AND (CDN.Dodatki.DOD_DodId <= " & dod_id_przed & ")", "", "FIRMA")
+                    If Tabela_Select_Dodatki.Rows.Count > 0 Then
+                        GenerujDokumenty._writeFileLOG("      Status Eksportu do OPT => " & "pominięto!" & vbNewLine & "dodatek już jest", Me)
+                        Continue For
+                    End If
 
                     ' --- CDN.Dodatki : sprawdzenie czy był wykonany insert pierwszego rekordu czyli to w którym: DOD_DodId, DOD_PraId, DOD_Nazwa, DOD_RdzId, DOD_Rodzaj
                     dod_id = Tabela_Insert("insert into CDN.Dodatki (" & TabelaDot_insert_TabelaZrodlowa_Kolumny_UNIKALNE_pom & ") values (" & INSERT_INTO_1 & ")", "DOD_DodId", "CDN.Dodatki", "FIRMA")
@@ -444,7 +450,7 @@ Public Class Eksport_OPT
                         ' --- CDN.DodatkiHist : sprawdzenie czy był wykonany insert pierwszego rekordu czyli to w którym: DOD_DodId, DOD_PraId, DOD_Nazwa, DOD_RdzId, DOD_Rodzaj
                         If Tabela_Insert("insert into CDN.DodatkiHist (" & TabelaHist_insert_TabelaZrodlowa_Kolumny_UNIKALNE_pom & ") values (" & INSERT_INTO_2 & ")", " DOH_DohId", " CDN.DodatkiHist", "FIRMA") <> 0 Then
                             ' --- obsługa komunikacji : zapis postępu procesu
-                            GenerujDokumenty._writeFileLOG("      Status Eksportu do OPT => " & Status_Eksportu, Me)
+                            GenerujDokumenty._writeFileLOG("      Status Eksportu do OPT => " & "wykonano", Me)
 
                         Else ' --- jeżeli nie udało się wykonać polecenia INSERT, czyli nie pobrano id nowo utworzonego rekordu
                             ' The CDN.Dodatki row written just before is kept when this second
@@ -458,6 +464,7 @@ Public Class Eksport_OPT
                         GenerujDokumenty._writeFileLOG("      Status Eksportu do OPT => " & Status_Eksportu & " =>" & INSERT_INTO_1, Me)
                     End If
                 Else
+                    Status_Eksportu = "niepowodzenie"
                     GenerujDokumenty._writeFileLOG("      Status Eksportu do OPT => " & "pominięto!" & vbNewLine & "brak pracownika", Me)
                 End If
 
@@ -469,8 +476,10 @@ Public Class Eksport_OPT
             GenerujDokumenty._writeFileLOG("      Status Eksportu do OPT => " & Status_Eksportu, Me)
         End If
 
+        Eksportuj_Do_Optimy_PPo = Status_Eksportu
+
         GenerujDokumenty._writeFileLOG("KONIEC Eksportu do OPT => Region=" & pom_Region & " Salon=" & pom_Salon & " Rok i miesiąc=" & pom_RokMiesiac, Me)
-    End Sub
+    End Function
 
 
     Private Function Eksportuj_Do_Optimy_PPr(pom_Region As String, pom_RokMiesiac As String, col_id1 As String) As String
@@ -508,14 +517,13 @@ Public Class Eksport_OPT
         Tabela_Select_Pr = Tabela_Select("*", "JK_Pr", " Pr_Region = '" & SQL_Tekst(pom_Region) & "' and Pr_Rok = " & SQL_Liczba(Mid(pom_RokMiesiac, 1, 4)) & " and Pr_Kwartal = " & SQL_Liczba(Mid(pom_RokMiesiac, 8, 2)), "", "WWW")
         ' --- pobieranie wlaściwego dodatku - PPr
         Tabela_Select_PPo = Tabela_Select("TWP_TwpId, TWP_Nazwa", "CDN.TypWyplata", "TWP_Nazwa='PPr'", "", "FIRMA")
+        Dim dod_id_przed As Integer = Tabela_Select("ISNULL(MAX(DOD_DodId), 0) AS ostatni", "CDN.Dodatki", "", "", "FIRMA").Rows(0)("ostatni")
 
         ' ----- sprawdzenie czy jest utworzony 
         If Tabela_Select_PPo.Rows.Count > 0 Then
 
             ' --- pętla dla każdego pracownika
             For Each row_Select In Tabela_Select_Pr.Rows
-                Status_Eksportu = "wykonano"
-
 
                 ' --- pobieranie id pracownika z pomocniczej_tabeli
                 Tabela_Select_Pracownik = Tabela_Select("PRE_PraId as PRE_PraId, RTRIM(PRE_Nazwisko) + ' ' + RTRIM(PRE_Imie1) AS pre_Nazwisko_imie", "CDN.PracEtaty", "PRE_PraId = " & row_Select("Pr_Osoba"), "", "FIRMA")
@@ -531,7 +539,11 @@ Public Class Eksport_OPT
                     rok_m_d = rok_m_d.AddMonths(1).AddDays(-1)
                     pom_Str = Format(rok_m_d, "yyyy-MM-dd")
 
-                    Tabela_Select_Dodatki = Tabela_Select("*", "CDN.Dodatki INNER JOIN CDN.DodatkiHist ON CDN.Dodatki.DOD_DodId = CDN.DodatkiHist.DOH_DodId", "(CDN.Dodatki.DOD_PraId =" & Tabela_Select_Pracownik.Rows(0)("PRE_PraId") & ") AND (CDN.Dodatki.DOD_Nazwa = '" & Tabela_Select_PPo.Rows(0)("TWP_Nazwa") & "') AND (CDN.DodatkiHist.DOH_WaznyOd = CONVERT(DATETIME, '" & SQL_Tekst(pom_RokMiesiac) & "-01 00:00:00', 102)) AND (CDN.DodatkiHist.DOH_WaznyDo = CONVERT(DATETIME, '" & pom_Str & " 00:00:00', 102))", "", "FIRMA")
+                    Tabela_Select_Dodatki = Tabela_Select("*", "CDN.Dodatki INNER JOIN CDN.DodatkiHist ON CDN.Dodatki.DOD_DodId = CDN.DodatkiHist.DOH_DodId", "(CDN.Dodatki.DOD_PraId =" & Tabela_Select_Pracownik.Rows(0)("PRE_PraId") & ") AND (CDN.Dodatki.DOD_Nazwa = '" & Tabela_Select_PPo.Rows(0)("TWP_Nazwa") & "') AND (CDN.DodatkiHist.DOH_WaznyOd = CONVERT(DATETIME, '" & SQL_Liczba(Mid(pom_RokMiesiac, 1, 4)) & "-" & pom_kw_miesiac & "-01 00:00:00', 102)) AND (CDN.DodatkiHist.DOH_WaznyDo = CONVERT(DATETIME, '" & pom_Str & " 00:00:00', 102)) AND (CDN.Dodatki.DOD_DodId <= " & dod_id_przed & ")", "", "FIRMA")
+                    If Tabela_Select_Dodatki.Rows.Count > 0 Then
+                        GenerujDokumenty._writeFileLOG("      Status Eksportu do OPT => " & "pominięto!" & vbNewLine & "dodatek już jest", Me)
+                        Continue For
+                    End If
 
                     ' --- CDN.Dodatki : sprawdzenie czy był wykonany insert pierwszego rekordu czyli to w którym: DOD_DodId, DOD_PraId, DOD_Nazwa, DOD_RdzId, DOD_Rodzaj
                     dod_id = Tabela_Insert("insert into CDN.Dodatki (" & TabelaDot_insert_TabelaZrodlowa_Kolumny_UNIKALNE_pom & ") values (" & INSERT_INTO_1 & ")", "DOD_DodId", "CDN.Dodatki", "FIRMA")
@@ -553,7 +565,7 @@ Public Class Eksport_OPT
                         ' --- CDN.DodatkiHist : sprawdzenie czy był wykonany insert pierwszego rekordu czyli to w którym: DOD_DodId, DOD_PraId, DOD_Nazwa, DOD_RdzId, DOD_Rodzaj
                         If Tabela_Insert("insert into CDN.DodatkiHist (" & TabelaHist_insert_TabelaZrodlowa_Kolumny_UNIKALNE_pom & ") values (" & INSERT_INTO_2 & ")", " DOH_DohId", " CDN.DodatkiHist", "FIRMA") <> 0 Then
                             ' --- obsługa komunikacji : zapis postępu procesu
-                            GenerujDokumenty._writeFileLOG("      Status Eksportu do OPT => " & Status_Eksportu, Me)
+                            GenerujDokumenty._writeFileLOG("      Status Eksportu do OPT => " & "wykonano", Me)
 
                         Else ' --- jeżeli nie udało się wykonać polecenia INSERT, czyli nie pobrano id nowo utworzonego rekordu
                             Status_Eksportu = "niepowodzenie"
@@ -565,6 +577,7 @@ Public Class Eksport_OPT
                         GenerujDokumenty._writeFileLOG("      Status Eksportu do OPT => " & Status_Eksportu & " =>" & INSERT_INTO_1, Me)
                     End If
                 Else
+                    Status_Eksportu = "niepowodzenie"
                     GenerujDokumenty._writeFileLOG("      Status Eksportu do OPT => " & "pominięto!" & vbNewLine & "brak pracownika", Me)
                 End If
 

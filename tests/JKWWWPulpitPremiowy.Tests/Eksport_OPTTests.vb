@@ -3,7 +3,7 @@ Imports System.IO
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-' Job 10: export to the payroll database (Eksport_OPT.aspx). Years 2044-2047, region PD.
+' Job 10: export to the payroll database (Eksport_OPT.aspx). Years 2044-2048, region PD.
 Public Class Eksport_OPTTests
 
     Private Const PD As String = "F/SIEC/PD/", KRK As String = "F/SIEC/PD/KRK/", KAT As String = "F/SIEC/PD/KAT/"
@@ -64,24 +64,27 @@ Public Class Eksport_OPTTests
     Public Sub Eksport_zablokowanego_miesiaca_zapisuje_dodatki_PPo_oznacza_go_i_pisze_log()
         Wyczysc(2044)
         AnalizyTests.Wpis(2, "2044-01-10", 50, 11, PD, KRK) : AnalizyTests.Wpis(2, "2044-01-20", 30, 12, PD, KRK) : AnalizyTests.Wpis(1, "2044-01-11", 10, 11, PD, KRK)
+        AnalizyTests.Wpis(2, "2044-01-25", 20, 11, PD, KRK)
         Blokada(KRK, 2044, 1)
         Dim p = Otworz()
         Dim e = Przycisk(p, "<td>2044-01</td><td>" & PD & "</td><td>" & KRK & "</td>", "E")
         Assert.NotEqual("", e)
         NowyLog()
         p.Zdarzenie(e, "")
-        Assert.Equal("11:PPo:101:2044-01-01:2044-01-31:50;12:PPo:101:2044-01-01:2044-01-31:30", Dodatki(2044))
+        Dim wyeksportowane = "11:PPo:101:2044-01-01:2044-01-31:50;11:PPo:101:2044-01-01:2044-01-31:20;12:PPo:101:2044-01-01:2044-01-31:30"
+        Assert.Equal(wyeksportowane, Dodatki(2044))
         Assert.Equal(True, Baza.Wartosc("SELECT Pbo_Eksport FROM JK_Pbo WHERE Pbo_Rok = 2044"))
         Dim log = NowyLog()
         Assert.Matches("START Eksportu do OPT => Region=F/SIEC/PD/ Salon=F/SIEC/PD/KRK/ Rok i miesiąc=2044-01(.|\n)*Status Eksportu do OPT => wykonano(.|\n)*KONIEC Eksportu do OPT => Region=F/SIEC/PD/ Salon=F/SIEC/PD/KRK/", log)
         Assert.DoesNotContain("<td>2044-01</td>", p.Html)
 
         ' exported months are listed under "exported", where "P" runs the export again without marking
+        ' and without writing the additions already in the payroll a second time
         p.Zdarzenie("RadioButtonList_PPo", "", "RadioButtonList_PPo", "1")
         Dim pr = Przycisk(p, "<td>2044-01</td><td>" & PD & "</td><td>" & KRK & "</td>", "P")
         Assert.Equal("", Przycisk(p, "<td>2044-01</td><td>" & PD & "</td><td>" & KRK & "</td>", "E"))
         p.Zdarzenie(pr, "")
-        Assert.Equal(4, Dodatki(2044).Split(";"c).Length)
+        Assert.Equal(wyeksportowane, Dodatki(2044))
         Assert.Equal(1, CInt(Baza.Wartosc("SELECT COUNT(*) FROM JK_Pbo WHERE Pbo_Rok = 2044")))
     End Sub
 
@@ -96,6 +99,19 @@ Public Class Eksport_OPTTests
         Assert.Equal("11:PPr:102:2045-06-01:2045-06-30:300;12:PPr:102:2045-06-01:2045-06-30:200", Dodatki(2045))
         Assert.Equal("2|0", Baza.Wartosc("SELECT COUNT(*) FROM JK_Pr WHERE Pr_Rok = 2045 AND Pr_Wys = 1") & "|" & Baza.Wartosc("SELECT COUNT(*) FROM JK_Pr WHERE Pr_Rok = 2045 AND Pr_Kwartal = 3 AND Pr_Wys = 1"))
         Assert.DoesNotContain("<td>2045 - 2</td>", p.Html)
+        p.Zdarzenie("RadioButtonList_PPr", "", "RadioButtonList_PPr", "1")
+        p.Zdarzenie(Przycisk(p, "<td>2045 - 2</td>", "P"), "")
+        Assert.Equal("11:PPr:102:2045-06-01:2045-06-30:300;12:PPr:102:2045-06-01:2045-06-30:200", Dodatki(2045))
+    End Sub
+
+    <Fact>
+    Public Sub Eksport_kwartalu_z_pominietym_pracownikiem_nie_oznacza_go_jako_wyslanego()
+        Wyczysc(2048)
+        Premia(2048, 1, 99, 100, 1) : Premia(2048, 1, 11, 300, 1)
+        Dim p = Otworz()
+        p.Zdarzenie(Przycisk(p, "<td>2048 - 1</td>", "E"), "")
+        Assert.Equal("11:PPr:102:2048-03-01:2048-03-31:300", Dodatki(2048))
+        Assert.Equal(0, CInt(Baza.Wartosc("SELECT COUNT(*) FROM JK_Pr WHERE Pr_Rok = 2048 AND Pr_Wys = 1")))
     End Sub
 
     <Fact>
@@ -134,6 +150,7 @@ Public Class Eksport_OPTTests
         End Try
         Assert.Equal("", Dodatki(2047))
         Assert.Equal(False, Baza.Wartosc("SELECT Pr_Wys FROM JK_Pr WHERE Pr_Rok = 2047"))
+        Assert.Equal(False, Baza.Wartosc("SELECT Pbo_Eksport FROM JK_Pbo WHERE Pbo_Rok = 2047"))
         Dim log = NowyLog()
         Assert.Contains("brak dodatku : PPr", log)
         Assert.Contains("brak dodatku : PPo", log)
