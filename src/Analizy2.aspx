@@ -60,6 +60,7 @@
         </Columns>
     </asp:GridView>
     <asp:Button ID="Button_Zapisz_Zasilenie" runat="server" Text="Zapisz" CausesValidation="False" />
+    <asp:CustomValidator ID="CustomValidator_Zapis" runat="server" ErrorMessage="Nie wszystkie wiersze zostały zapisane - sprawdź kwoty!" ForeColor="Red"></asp:CustomValidator>
     <h4>Powody premiowe - suma punktów</h4>
     <asp:Chart ID="Chart1" runat="server"><Series><asp:Series Name="Series1"></asp:Series></Series><ChartAreas><asp:ChartArea Name="ChartArea1"></asp:ChartArea></ChartAreas></asp:Chart>
     <h4>Powody premiowe - liczba</h4>

@@ -203,6 +203,15 @@ Partial Public Class Analizy2
     Protected WithEvents Button_Zapisz_Zasilenie As Global.System.Web.UI.WebControls.Button
 
     '''<summary>
+    '''CustomValidator_Zapis control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents CustomValidator_Zapis As Global.System.Web.UI.WebControls.CustomValidator
+
+    '''<summary>
     '''Chart1 control.
     '''</summary>
     '''<remarks>

@@ -90,6 +90,10 @@ Public Class Analizy2
 
             CheckBox1.Checked = Session("Analizy2_Checked_Nazwisko")
 
+            ' A save that left a row unsaved is reported once, on the rebuild after its redirect.
+            CustomValidator_Zapis.IsValid = Session("Analizy2_Zapis_Niepowodzenie") <> True
+            Session("Analizy2_Zapis_Niepowodzenie") = False
+
             Dim dt_Salony_Count, dt_Zs, dt_Zs_Niestandardowe, dt_Potracenia, dt_Podstawowe As New DataTable
 
             ' Counts level-4 centres whose node address starts with the region's address, which
@@ -359,7 +363,7 @@ Public Class Analizy2
             sqlcommand = sqlcommand & "ISNULL((SELECT     Pr_Uwagi " &
                                          "FROM          JK_Pr AS JK_Pr_1 " &
                                          "WHERE      (Pr_Region = derivedtbl_1.Pe_Region) AND (Pr_Rok = derivedtbl_1.Rok) AND (Pr_Kwartal = derivedtbl_1.Miesiac) AND " &
-                                                  " (Pr_Osoba = derivedtbl_1.Pe_Osoba)), 0) AS Uwagi"
+                                                  " (Pr_Osoba = derivedtbl_1.Pe_Osoba)), ' ') AS Uwagi"
 
             sql_tabela = "(SELECT     Pe_Osoba, Pe_Region, YEAR(Pe_Data) AS Rok, DATEPART(quarter, Pe_Data) AS Miesiac, (SELECT     TOP (1) " & sql_Pr_Osoba & " AS Expr1 FROM " & My.Settings._Serwer_BazaFirmowa & ".CDN.Pracidx"
 
@@ -459,8 +463,8 @@ Public Class Analizy2
     ''' <summary>
     ''' Saves every grid row as one record keyed by region, year, quarter and person. It tries an
     ''' update first and inserts only when the update call returns 0. Each row runs in its own Try,
-    ''' so a row whose amount or person ID fails to convert is skipped silently while the other rows
-    ''' are still saved. The page is then rebuilt from the session.
+    ''' so a row whose amount or person ID fails to convert is skipped while the other rows are
+    ''' still saved; such a row, or a failed insert, shows CustomValidator_Zapis on the rebuilt page.
     ''' </summary>
     Protected Sub Button_Zapisz_Zasilenie_Click(sender As Object, e As EventArgs) Handles Button_Zapisz_Zasilenie.Click
 
@@ -503,7 +507,7 @@ Public Class Analizy2
                                                " and Pr_Kwartal = " & Session_Analizy2_Dodaj_Kwartal &
                                                " and Pr_Osoba = " & Pe_Osoba, "WWW") = 0 Then
 
-                    Tabela_Insert("INSERT INTO JK_Pr (Pr_Region, Pr_Rok, Pr_Kwartal, Pr_Osoba, Pr_Kwota, Pr_Opis, " &
+                    If Tabela_Insert("INSERT INTO JK_Pr (Pr_Region, Pr_Rok, Pr_Kwartal, Pr_Osoba, Pr_Kwota, Pr_Opis, " &
                                   "Pr_Zatw, Pr_Wys, Pr_Odrzucone, Pr_Uwagi) " &
                                   "VALUES(N'" & Session_Analizy2_Region & "'," &
                                     Session_Analizy2_Dodaj_Rok & "," &
@@ -514,10 +518,10 @@ Public Class Analizy2
                                     CheckBox1_checked & "," &
                                     CheckBox2_checked & "," &
                                     CheckBox3_checked & ",N'" &
-                                    TextBox3_text & "')", "Pr_ID", "JK_Pr", "WWW")
+                                    TextBox3_text & "')", "Pr_ID", "JK_Pr", "WWW") = 0 Then Session("Analizy2_Zapis_Niepowodzenie") = True
                 End If
             Catch ex As Exception
-                'Nothing
+                Session("Analizy2_Zapis_Niepowodzenie") = True
             End Try
         Next
 

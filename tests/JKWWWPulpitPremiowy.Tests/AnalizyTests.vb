@@ -127,6 +127,11 @@ Public Class AnalizyTests
         Assert.Equal("2|77", String.Join("|", Baza.Tabela("SELECT Pr_Kwartal, Pr_Kwota FROM JK_Pr WHERE Pr_Rok = 2042").Rows(0).ItemArray.Select(Function(v) CDec(v).ToString("0"))))
         Assert.Matches("value=""77.00"" name=""[^""]*" & Regex.Escape(Wiersz(p, "P006")) & "TextBox1""", p.Html)
         Assert.Equal("77", p.Tekst("Label_B_wykozystany").Trim())
+
+        ' an amount that is no number is not saved, and the page says so
+        Assert.Equal("", Dane.Komunikat(p.Html, "CustomValidator_Zapis"))
+        p.Kliknij("Button_Zapisz_Zasilenie", Wiersz(p, "P006") & "TextBox1", "7x")
+        Assert.Equal("Nie wszystkie wiersze zostały zapisane - sprawdź kwoty!", Dane.Komunikat(p.Html, "CustomValidator_Zapis"))
     End Sub
 
     <Fact>
