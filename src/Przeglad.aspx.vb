@@ -259,7 +259,7 @@ Public Class Przeglad
                     PPe = Tabela_Select("isnull(sum(Pe_Wartosc),0) as [Pe_Wartosc]", "JK_Pe", _
                                         IIf(Session("Button_Kierownik") Or Session("Button_KNF") Or Session("Button_Kontrolny"), " (Pe_Region = '" & DropDownList_Region.SelectedValue.ToString.Trim & "') and ", "") &
                                         " (Pe_Typ =2) and (Year(Pe_Data)= " & Session("Przeglad_Rok") & " and " & SQL_Kwartal & ") " & _
-                                        IIf(Session("Button_Kierownik") = False And Session("Button_KNF") = False, " and Pe_Osoba = " & Session("Użytkownik_ID"), ""), "", "WWW")
+                                        IIf(Session("Button_Kierownik") = False And Session("Button_KNF") = False, " and Pe_Osoba = " & Session("Użytkownik_Optima_Operator"), ""), "", "WWW")
                     If PPe.Rows.Count > 0 Then
                         Label_Z_Potracenia.Text = Format(PPe.Rows(0).Item("Pe_Wartosc"), "# ### ##0")
                     Else
@@ -373,7 +373,7 @@ Public Class Przeglad
                     Ile_Powodow.Font.Bold = True
 
                     Ile_Powodow.Text = "RAZEM:"
-                    GridView_PPo.FooterRow.Cells(IIf(Session("Przeglad_PokazOpis_PPo"), 2, 1)).Controls.Add(Ile_Powodow)
+                    GridView_PPo.FooterRow.Cells(IIf(Session("Przeglad_PokazOpis_PPo"), 2, 1) + IIf(Session("Button_KNF") = True, 1, 0)).Controls.Add(Ile_Powodow)
 
                     Dim TBL_SUM_PPe As DataTable
                     TBL_SUM_PPe = Tabela_Select("isnull(sum(Pe_Wartosc),0) as [Pe_Wartosc]", "JK_Pe", SQL_Where_PPo,
@@ -390,7 +390,7 @@ Public Class Przeglad
                         Label_Z_Potracenia.Text = 0
                     End If
 
-                    GridView_PPo.FooterRow.Cells(IIf(Session("Przeglad_PokazOpis_PPo"), 3, 2)).Controls.Add(PPe_SUM)
+                    GridView_PPo.FooterRow.Cells(IIf(Session("Przeglad_PokazOpis_PPo"), 3, 2) + IIf(Session("Button_KNF") = True, 1, 0)).Controls.Add(PPe_SUM)
                 End If
 
                 GridView_PPo.Columns(GridView_PPo.Columns.Count - 1).Visible = False
@@ -495,7 +495,7 @@ Public Class Przeglad
                     Ile_Powodow.Font.Bold = True
 
                     Ile_Powodow.Text = "RAZEM:"
-                    GridView_PPr.FooterRow.Cells(IIf(Session("Przeglad_PokazOpis_PPr"), 2, 1)).Controls.Add(Ile_Powodow)
+                    GridView_PPr.FooterRow.Cells(IIf(Session("Przeglad_PokazOpis_PPr"), 2, 1) + IIf(Session("Button_KNF") = True, 1, 0)).Controls.Add(Ile_Powodow)
 
                     Dim TBL_SUM_PPe As DataTable
                     TBL_SUM_PPe = Tabela_Select("isnull(sum(Pe_Wartosc),0) as [Pe_Wartosc]", "JK_Pe", SQL_Where_PPr,
@@ -510,7 +510,7 @@ Public Class Przeglad
                         PPe_SUM.Text = 0
                     End If
 
-                    GridView_PPr.FooterRow.Cells(IIf(Session("Przeglad_PokazOpis_PPr"), 3, 2)).Controls.Add(PPe_SUM)
+                    GridView_PPr.FooterRow.Cells(IIf(Session("Przeglad_PokazOpis_PPr"), 3, 2) + IIf(Session("Button_KNF") = True, 1, 0)).Controls.Add(PPe_SUM)
                 End If
 
                 GridView_PPr.Columns(GridView_PPr.Columns.Count - 1).Visible = False
@@ -793,6 +793,10 @@ Public Class Przeglad
                 Try
                     Zasilenie = TextBox_Kwota_Zasilenia.Text
                 Catch ex As Exception
+                    ' An amount that is no number is marked and saves nothing; the page shows as posted.
+                    TextBox_Kwota_Zasilenia.BackColor = Color.Red
+                    Panel_Zestawienie.Visible = True
+                    Return
                 End Try
                 Tabela_WykonajPolecenie("update JK_Zs set Zs_Bazowa = " & Zasilenie & " where Zs_ID = " & RowS.Cells(GridView_Zasilenie.Columns.Count - 1).Text, "WWW")
 
@@ -812,6 +816,9 @@ Public Class Przeglad
                 Try
                     Zasilenie = TextBox_Kwota_Zasilenia.Text
                 Catch ex As Exception
+                    TextBox_Kwota_Zasilenia.BackColor = Color.Red
+                    Panel_Zestawienie.Visible = True
+                    Return
                 End Try
                 Tabela_WykonajPolecenie("update JK_Zs set Zs_Niestandardowe = " & Zasilenie & " where Zs_ID = " & RowS.Cells(GridView_Zasilenie.Columns.Count - 1).Text, "WWW")
             End If
@@ -844,6 +851,9 @@ Public Class Przeglad
             Try
                 Zasilenie_Bazowe = TextBox_Zasilenie_Bazowe.Text
             Catch ex As Exception
+                TextBox_Zasilenie_Bazowe.BackColor = Color.Red
+                Panel_Zestawienie.Visible = True
+                Return
             End Try
 
 
@@ -851,6 +861,9 @@ Public Class Przeglad
             Try
                 Zasilenie_Niestandardowe = TextBox_Zasilenie_Niestandardowe.Text
             Catch ex As Exception
+                TextBox_Zasilenie_Niestandardowe.BackColor = Color.Red
+                Panel_Zestawienie.Visible = True
+                Return
             End Try
 
             Tabela_WykonajPolecenie("update JK_Zs set Zs_Bazowa = " & Zasilenie_Bazowe & ", " & _
@@ -916,6 +929,9 @@ Public Class Przeglad
         Try
             Zasilenie = TextBox_Kwota_Zasilenia1.Text
         Catch ex As Exception
+            TextBox_Kwota_Zasilenia1.BackColor = Color.Red
+            Panel_Zestawienie.Visible = True
+            Return
         End Try
 
         Dim SQL_Kwartal_Zasilenia As String = ""

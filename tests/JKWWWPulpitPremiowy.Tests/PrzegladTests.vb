@@ -95,10 +95,26 @@ Public Class PrzegladTests
         Assert.DoesNotContain("Button_Dodaj_Dodatkowa1", p.Html)
     End Sub
 
+    <Fact>
+    Public Sub Kwota_zasilenia_ktora_nie_jest_liczba_jest_oznaczona_i_niczego_nie_zeruje()
+        Baza.Tabela("DELETE FROM JK_Zs WHERE Zs_Rok = 2036")
+        Dim p = Dane.Przeglad("admin", "Admin#2026", 2036, 1, "CheckBox_Pokaz_Zbiorcze")
+        Baza.Tabela("UPDATE JK_Zs SET Zs_Bazowa = 500, Zs_Niestandardowe = 50 WHERE Zs_Rok = 2036")
+        p.Zdarzenie("CheckBox1", "", "CheckBox1", Nothing)
+        Dim zle = Pole(p, "KRK", 2, "TextBox_Zasilenie_Niestandardowe")
+        p.Kliknij("Button_Zapisz_Zasilenie", zle, "5O")
+        Assert.Matches("name=""" & Regex.Escape(zle) & """[^>]*background-color:Red", p.Html)
+        p.Kliknij("Button_Dodaj_Bazowa", Pole(p, "KAT", 3, "CheckBox_Zaznaczenie"), "on", "TextBox_Kwota_Zasilenia", "1.5")
+        Assert.Matches("\$TextBox_Kwota_Zasilenia""[^>]*background-color:Red", p.Html)
+        p.Zdarzenie("CheckBox1", "", "CheckBox1", "on")
+        p.Kliknij("Button_Dodaj_Dodatkowa1", "TextBox_Kwota_Zasilenia1", "sto")
+        Assert.Equal(24, CInt(Baza.Wartosc("SELECT COUNT(*) FROM JK_Zs WHERE Zs_Rok = 2036 AND Zs_Bazowa = 500 AND Zs_Niestandardowe = 50")))
+    End Sub
+
     ' Full name of an input in the funding grid row of the shop (code) and month.
     Private Shared Function Pole(p As Przegladarka, salon As String, miesiac As Integer, id As String) As String
         Dim w = Dane.Wiersze(p.Html, "GridView_Zasilenie")
-        Dim i = w.FindIndex(Function(r) r(1).StartsWith("[" & salon & "]") AndAlso r(2) = "2032/" & miesiac)
+        Dim i = w.FindIndex(Function(r) r(1).StartsWith("[" & salon & "]") AndAlso r(2).EndsWith("/" & miesiac))
         Return p.Nazwa("ctl" & (i + 1).ToString("00") & "$" & id)
     End Function
 
