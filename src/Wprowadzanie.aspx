@@ -74,7 +74,8 @@
         </tr>
         <tr>
             <td></td>
-            <td><asp:Button ID="Button_Zapisz" runat="server" Text="Zapisz" /></td>
+            <td><asp:Button ID="Button_Zapisz" runat="server" Text="Zapisz" />
+                <asp:CustomValidator ID="CustomValidator_Zapis" runat="server" ErrorMessage="Zapis nie powiódł się!" ForeColor="Red"></asp:CustomValidator></td>
         </tr>
     </table>
 </asp:Content>

@@ -9,6 +9,9 @@ Imports System.Web.UI.WebControls
 Public Class Wprowadzanie
     Inherits System.Web.UI.Page
 
+    ' The message of a failed save, beside Button_Zapisz in the markup.
+    Protected WithEvents CustomValidator_Zapis As Global.System.Web.UI.WebControls.CustomValidator
+
     ''' <summary>
     ''' Redirects to the login page when no user is in Session, then fills the form from Session
     ''' values.
@@ -445,14 +448,6 @@ Public Class Wprowadzanie
 
         Try
 
-            If Session("Wprowadzanie_Edycja") Then
-
-                ' Editing never changes the old row: it is marked archived and a new row is
-                ' inserted, so earlier versions stay in JK_Pe.
-                Tabela_WykonajPolecenie("update JK_Pe set Pe_Archiwalny = 1 where Pe_ID = " & CLng(Session("Wprowadzanie_Dodaj_Edycja_ID")), "WWW")
-
-            End If
-
             Dim pola As String = "Pe_Typ, Pe_Powod, Pe_Data, Pe_Wartosc, Pe_Osoba, Pe_Opis, Pe_Operator, Pe_ZaOkres, Pe_Region, Pe_Salon, Pe_DateTime"
             Dim wartosci As String = ""
             ' Pe_Typ is 1 for a bonus reason (PPr) and 2 for a deduction.
@@ -494,7 +489,16 @@ Public Class Wprowadzanie
             wartosci = wartosci & "N'" & Tekst(DropDownList_Salon.SelectedValue.ToString.Trim) & "',"
             wartosci = wartosci & "getdate()"
 
-            Tabela_WykonajPolecenie("INSERT INTO JK_Pe (" & pola & ") VALUES (" & wartosci & ")", "WWW")
+            ' Tabela_WykonajPolecenie gives 0 when the statement fails.
+            If Tabela_WykonajPolecenie("INSERT INTO JK_Pe (" & pola & ") VALUES (" & wartosci & ")", "WWW") = 0 Then Throw New Exception("INSERT JK_Pe")
+
+            If Session("Wprowadzanie_Edycja") Then
+
+                ' Editing never changes the old row: once the new row is inserted, the old one is
+                ' marked archived, so earlier versions stay in JK_Pe.
+                Tabela_WykonajPolecenie("update JK_Pe set Pe_Archiwalny = 1 where Pe_ID = " & CLng(Session("Wprowadzanie_Dodaj_Edycja_ID")), "WWW")
+
+            End If
 
             Session("Wprowadzanie_Edycja") = False
 
@@ -506,7 +510,8 @@ Public Class Wprowadzanie
 
         Catch ex As Exception
 
-            Dim blad = 0
+            ' A failed save is shown on the page; nothing was archived.
+            CustomValidator_Zapis.IsValid = False
 
         End Try
 
@@ -585,8 +590,8 @@ Public Class Wprowadzanie
         ' Switching to another region resets the entry date to now.
         If Session("Wprowadzanie_Region") <> DropDownList_Region.SelectedValue Then
 
-            Session("Wprowadzanie_Dodaj_Data") = Now
-            TextBox_Data_Oceny.Text = Now
+            Session("Wprowadzanie_Dodaj_Data") = Format(Now, "yyyy-MM-dd")
+            TextBox_Data_Oceny.Text = Session("Wprowadzanie_Dodaj_Data")
 
         End If
 
@@ -602,8 +607,8 @@ Public Class Wprowadzanie
         ' Switching to another shop resets the entry date to now.
         If Session("Wprowadzanie_Salon") <> DropDownList_Salon.SelectedValue Then
 
-            Session("Wprowadzanie_Dodaj_Data") = Now
-            TextBox_Data_Oceny.Text = Now
+            Session("Wprowadzanie_Dodaj_Data") = Format(Now, "yyyy-MM-dd")
+            TextBox_Data_Oceny.Text = Session("Wprowadzanie_Dodaj_Data")
 
         End If
 
@@ -626,6 +631,14 @@ Public Class Wprowadzanie
     End Sub
 
     Protected Sub TextBox_Data_Oceny_TextChanged(sender As Object, e As EventArgs) Handles TextBox_Data_Oceny.TextChanged
+
+        ' A text that is no date is flagged as a wrong date and not taken; saving stays hidden until
+        ' a date is typed.
+        If TextBox_Data_Oceny.Text.Trim <> "" And Not IsDate(TextBox_Data_Oceny.Text) Then
+            RequiredFieldValidator2.IsValid = False
+            Button_Zapisz.Visible = False
+            Return
+        End If
 
         Session("Wprowadzanie_Dodaj_Data") = TextBox_Data_Oceny.Text
 

@@ -37,8 +37,26 @@ Public Class WprowadzanieTests
         Assert.Equal("Data spoza wybranego kwartału!", Dane.Komunikat(p.Html, "RequiredFieldValidator2"))
         p.Zdarzenie("DropDownList_Kwartal", "", "DropDownList_Kwartal", "2")
         Assert.Equal("", Dane.Komunikat(p.Html, "RequiredFieldValidator2"))
+        p.Zdarzenie("TextBox_Data_Oceny", "", "TextBox_Data_Oceny", "2033-04-31")
+        Assert.Equal("Data spoza wybranego kwartału!", Dane.Komunikat(p.Html, "RequiredFieldValidator2"))
+        Assert.DoesNotContain("$Button_Zapisz""", p.Html)
         p.Zdarzenie("TextBox_Data_Oceny", "", "TextBox_Data_Oceny", "2034-05-01")
         Assert.Equal("Data spoza wybranego kwartału!", Dane.Komunikat(p.Html, "RequiredFieldValidator2"))
+    End Sub
+
+    <Fact>
+    Public Sub Nieudany_zapis_jest_pokazany()
+        Baza.Tabela("DELETE FROM JK_Pe WHERE YEAR(Pe_Data) = 2037")
+        Dim pj = Dane.PowodPPr("T17 Raz w regionie")
+        Baza.Tabela("UPDATE JK_PPr SET PPr_Salonow = 1, PPr_Kiedy = N'T17 jednorazowo' WHERE PPr_ID = " & pj)
+        Dane.Wpis(1, pj, "2037-02-06", 10, 13, "Już przyznany", Dane.KAT)
+        Dim p = Dane.Przeglad("admin", "Admin#2026", 2037, 1, "CheckBox_Pokaz_PPr")
+        p.Kliknij("Button_Dodaj_PPr")
+        p.Zdarzenie("TextBox_Data_Oceny", "", "TextBox_Data_Oceny", "2037-02-10")
+        p.Zdarzenie("RadioButtonList_Typ_Powodu", "", "RadioButtonList_Typ_Powodu", "T17 jednorazowo")
+        p.Kliknij("Button_Zapisz", "TextBox_Uzasadnienie", "Bez powodu")
+        Assert.Equal("Zapis nie powiódł się!", Dane.Komunikat(p.Html, "CustomValidator_Zapis"))
+        Assert.Equal(1, CInt(Baza.Wartosc("SELECT COUNT(*) FROM JK_Pe WHERE YEAR(Pe_Data) = 2037")))
     End Sub
 
     <Fact>
