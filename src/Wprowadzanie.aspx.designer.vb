@@ -228,4 +228,13 @@ Partial Public Class Wprowadzanie
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
     Protected WithEvents Button_Zapisz As Global.System.Web.UI.WebControls.Button
+
+    '''<summary>
+    '''CustomValidator_Zapis control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents CustomValidator_Zapis As Global.System.Web.UI.WebControls.CustomValidator
 End Class

@@ -9,9 +9,6 @@ Imports System.Web.UI.WebControls
 Public Class Wprowadzanie
     Inherits System.Web.UI.Page
 
-    ' The message of a failed save, beside Button_Zapisz in the markup.
-    Protected WithEvents CustomValidator_Zapis As Global.System.Web.UI.WebControls.CustomValidator
-
     ''' <summary>
     ''' Redirects to the login page when no user is in Session, then fills the form from Session
     ''' values.
