@@ -265,7 +265,8 @@ Public Class Wprowadzanie
                             ' PraId.
                             Session("Wprowadzanie_Oceniany") = DropDownList_Oceniany.Text
                             TextBox_Data_Oceny.Text = Format(tabela_edycja.Rows(0)("Pe_Data"), "yyyy-MM-dd")
-                            DropDownList_Powod.SelectedValue = tabela_edycja.Rows(0)("Pe_Powod")
+                            ' The entry's own reason is preselected only in the list of all types, where it is listed.
+                            If Session("Wprowadzanie_Dodaj_Typ_Powodu") = 0 Then DropDownList_Powod.SelectedValue = tabela_edycja.Rows(0)("Pe_Powod")
                             TextBox_Uzasadnienie.Text = tabela_edycja.Rows(0)("Pe_Opis")
 
                         End If
