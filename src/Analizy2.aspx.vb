@@ -617,7 +617,7 @@ Public Class Analizy2
 
     End Sub
 
-    Protected Sub CheckBoxList1_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CheckBoxList_Wybrane_Osoby.SelectedIndexChanged
+    Protected Sub CheckBoxList_Wybrane_Osoby_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CheckBoxList_Wybrane_Osoby.SelectedIndexChanged
 
     End Sub
 

@@ -716,7 +716,7 @@ Public Class Knf
         wypelnij_salony()
 
     End Sub
-    Protected Sub RadioButtonList1_SelectedIndexChanged1(sender As Object, e As EventArgs) Handles RadioButtonList1.SelectedIndexChanged
+    Protected Sub RadioButtonList1_SelectedIndexChanged(sender As Object, e As EventArgs) Handles RadioButtonList1.SelectedIndexChanged
         Session("Knf_Load") = True
         Session("Knf_Typ_Usera") = Me.RadioButtonList1.SelectedIndex
         Response.Redirect("~/Knf.aspx")

@@ -662,7 +662,7 @@ Public Class Przeglad
 
     End Sub
 
-    Private Sub GridView1_RowCreated(sender As Object, e As GridViewRowEventArgs) Handles GridView_PPr.RowCreated
+    Private Sub GridView_PPr_RowCreated(sender As Object, e As GridViewRowEventArgs) Handles GridView_PPr.RowCreated
 
     End Sub
 

@@ -40,10 +40,7 @@ Public Class Site1
 
     End Sub
 
-    ''' <summary>
-    ''' Handles connects this to Button_Analizy; the method name plays no part.
-    ''' </summary>
-    Protected Sub Button_Profil0_Click(sender As Object, e As EventArgs) Handles Button_Analizy.Click
+    Protected Sub Button_Analizy_Click(sender As Object, e As EventArgs) Handles Button_Analizy.Click
 
         Session("Analizy1_Load") = True
 
