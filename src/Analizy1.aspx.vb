@@ -17,10 +17,8 @@ Public Class Analizy1
             Response.Redirect("Logowanie.aspx")
         End If
 
-        Dim Button_KNF As Button
         ' Button_KNF lives on the master page and is hidden while this page is shown.
-        Button_KNF = Master.FindControl("Button_KNF")
-        Button_KNF.Visible = False
+        Master.FindControl("Button_KNF").Visible = False
 
         If Session("Analizy1_Load") = True Then
             'UZUPELNIENIE WSZYSTKICH DANYCH

@@ -15,10 +15,8 @@ Public Class Analizy2
         If Session("Użytkownik_ID") = 0 Or IsNothing(Session("Użytkownik_ID")) = True Then
             Response.Redirect("Logowanie.aspx")
         End If
-        Dim b As Button
         ' The master page's Button_KNF is hidden on this page.
-        b = Master.FindControl("Button_KNF")
-        b.Visible = False
+        Master.FindControl("Button_KNF").Visible = False
 
         Dim sql_MONTH_Pe_Data, sql_Pr_Osoba, sqlcommand, sql_tabela As String
         sql_MONTH_Pe_Data = ""

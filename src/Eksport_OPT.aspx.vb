@@ -7,11 +7,9 @@ Public Class Eksport_OPT
         If Session("Użytkownik_ID") = 0 Or IsNothing(Session("Użytkownik_ID")) Then
             Response.Redirect("Logowanie.aspx")
         End If
-        Dim pom_button As Button
         ' The master page must contain a control named Button_KNF, otherwise setting Visible on
         ' the next line throws.
-        pom_button = Master.FindControl("Button_KNF")
-        pom_button.Visible = False
+        Master.FindControl("Button_KNF").Visible = False
 
         ' Every handler saves its state in Session, sets Eksport_OPT_Load and redirects back here.
         ' This block restores that state once and then clears the flag, so a later postback

@@ -8,8 +8,7 @@ Public Class Knf
         If Session("Użytkownik_ID") = 0 Or IsNothing(Session("Użytkownik_ID")) Then Response.Redirect("Logowanie.aspx")
 
 
-        Dim pom_button As Button = Master.FindControl("Button_KNF")
-        pom_button.Visible = False
+        Master.FindControl("Button_KNF").Visible = False
 
         If Session("Knf_Load") = True Then
             If Session("Knf_CheckBox_Pokaz_Salony") = True Then

@@ -10,15 +10,11 @@ Public Class Logowanie
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
-        Dim objLabel As Label = CType(Master.FindControl("Label_Zalogowany_Jako"), Label)
-        objLabel.Visible = False
-        Dim objButton2 As Button = CType(Master.FindControl("Button_WYLOGUJ"), Button)
-        objButton2.Visible = False
-        Dim objButton3 As Button = CType(Master.FindControl("Button_KNF"), Button)
-        objButton3.Visible = False
+        Master.FindControl("Label_Zalogowany_Jako").Visible = False
+        Master.FindControl("Button_WYLOGUJ").Visible = False
+        Master.FindControl("Button_KNF").Visible = False
 
-        Dim objButton5 As Button = CType(Master.FindControl("Button_Profil"), Button)
-        objButton5.Visible = False
+        Master.FindControl("Button_Profil").Visible = False
 
 
 

@@ -13,9 +13,7 @@ Public Class OPE_Szczegoly
         End If
 
         ' Pobranie zawartosci Menu ze strony nadrzednej (Site.master)
-        Dim Button_KNF As Button = DirectCast(Master.FindControl("Button_KNF"), Button)
-
-        Button_KNF.Visible = False
+        Master.FindControl("Button_KNF").Visible = False
 
         RadioButtonList1.Enabled = Session("Button_KNF")
         CheckBox_Eksport_OPT.Enabled = Session("Button_KNF")

@@ -16,13 +16,13 @@ Public Class Przeglad
             Response.Redirect("Logowanie.aspx")
         End If
 
-        DirectCast(Master.FindControl("Button_KNF"), Button).Visible = Session("Button_KNF")
+        Master.FindControl("Button_KNF").Visible = Session("Button_KNF")
 
-        DirectCast(Master.FindControl("Button_Analizy"), Button).Visible = (Session("Button_KNF") Or Session("Button_Kontrolny") Or Session("Button_Kierownik"))
-        DirectCast(Master.FindControl("Button_Premie"), Button).Visible = (Session("Button_KNF") Or Session("Button_Kontrolny") Or Session("Button_Kierownik"))
+        Master.FindControl("Button_Analizy").Visible = (Session("Button_KNF") Or Session("Button_Kontrolny") Or Session("Button_Kierownik"))
+        Master.FindControl("Button_Premie").Visible = (Session("Button_KNF") Or Session("Button_Kontrolny") Or Session("Button_Kierownik"))
 
-        DirectCast(Master.FindControl("Button_Eksport_OPT"), Button).Visible = Session("Button_Eksport_OPT")
-        DirectCast(Master.FindControl("Button_Profil"), Button).Visible = Session("Button_Profil")
+        Master.FindControl("Button_Eksport_OPT").Visible = Session("Button_Eksport_OPT")
+        Master.FindControl("Button_Profil").Visible = Session("Button_Profil")
 
         Panel_Zestawienie.Visible = False
         If Session("Przeglad_Load") = True Then

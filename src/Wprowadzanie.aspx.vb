@@ -22,10 +22,9 @@ Public Class Wprowadzanie
         End If
 
         'Wyłaczamy button raportow dla KNF
-        Dim Button_KNF As Button = Master.FindControl("Button_KNF")
         ' The master page must contain Button_KNF; FindControl returns Nothing otherwise and this
         ' line throws.
-        Button_KNF.Visible = False
+        Master.FindControl("Button_KNF").Visible = False
 
         ' The page is built only when a handler has set Wprowadzanie_Load and redirected here.
         ' Every selection change goes through Session and a fresh GET, so any new control state

@@ -15,16 +15,13 @@ Public Class Wylogowano
       Label2.Visible = Not Session("_Użytkownik_Zablokowany")
 
       '' PRZESZUKUJEMY WSZYSTKIE ELEMENTY KONTROLUJĄCE NA STRONIE GŁOWNEJ
-      Dim t_Label_Zalogowany_Jako As Label = Me.Master.FindControl("Label_Zalogowany_Jako")
       ' The master page must hold these three controls; otherwise FindControl returns Nothing and
       ' setting Visible throws.
-      t_Label_Zalogowany_Jako.Visible = False
+      Me.Master.FindControl("Label_Zalogowany_Jako").Visible = False
 
-      Dim t_Button_WYLOGUJ As Button = Me.Master.FindControl("Button_WYLOGUJ")
-      t_Button_WYLOGUJ.Visible = False
+      Me.Master.FindControl("Button_WYLOGUJ").Visible = False
 
-      Dim t_Button_KNF As Button = Me.Master.FindControl("Button_KNF")
-      t_Button_KNF.Visible = False
+      Me.Master.FindControl("Button_KNF").Visible = False
 
       ' Clear only after the blocked-account values are read above; clearing earlier would leave
       ' Label3 without its text and flag.
