@@ -130,7 +130,7 @@ Public Class Analizy2
             'potracenia
             dt_Potracenia = Tabela_Select("isnull(sum(Pe_Wartosc),0) as [Pe_Wartosc]",
                                         "JK_Pe",
-                                        IIf(Session("Button_Kierownik") Or Session("Button_KNF") Or Session("Button_Kontrolny"), " (Pe_Region = '" & Sql_Tekst(DropDownList_Region.SelectedValue.ToString.Trim) & "') and ", "") & " (Pe_Typ =2) " &
+                                        IIf(Session("Button_Kierownik") Or Session("Button_KNF") Or Session("Button_Kontrolny"), " (Pe_Region = '" & Sql_Tekst(DropDownList_Region.SelectedValue.Trim) & "') and ", "") & " (Pe_Typ =2) " &
                                         "and (Year(Pe_Data)= " & Session("Analizy2_Dodaj_Rok") & " and Month(Pe_Data) in (" & sql_MONTH_Pe_Data.Replace(";", ",") & ")) " &
                                         IIf(Session("Button_Kierownik") = False And Session("Button_KNF") = False, " and Pe_Osoba = " & Session("Użytkownik_Optima_Operator"), ""),
                                         "",

@@ -557,7 +557,7 @@ Public Class Eksport_OPT
                         pom_Str = Format(rok_m_d, "yyyy-MM-dd")
 
 
-                        INSERT_INTO_2 = "" & dod_id.ToString & "," & Tabela_Select_PPo.Rows(0)("TWP_TwpId") & ",NULL,'" & Tabela_Select_PPo.Rows(0)("TWP_Nazwa") & "','1900-01-01 00:00:00','2999-12-31 00:00:00','" & SQL_Liczba(Mid(pom_RokMiesiac, 1, 4)) & "-" & pom_kw_miesiac & "-01 00:00:00','" & pom_Str & " 00:00:00'," & pom_Str10.ToString.Replace(",", ".") & ",0,'','',1,1,'" & Format(Now, "yyyy-MM-dd HH:mm:ss") & "',1,1,'" & Format(Now, "yyyy-MM-dd HH:mm:ss") & "'"
+                        INSERT_INTO_2 = "" & dod_id.ToString & "," & Tabela_Select_PPo.Rows(0)("TWP_TwpId") & ",NULL,'" & Tabela_Select_PPo.Rows(0)("TWP_Nazwa") & "','1900-01-01 00:00:00','2999-12-31 00:00:00','" & SQL_Liczba(Mid(pom_RokMiesiac, 1, 4)) & "-" & pom_kw_miesiac & "-01 00:00:00','" & pom_Str & " 00:00:00'," & pom_Str10.Replace(",", ".") & ",0,'','',1,1,'" & Format(Now, "yyyy-MM-dd HH:mm:ss") & "',1,1,'" & Format(Now, "yyyy-MM-dd HH:mm:ss") & "'"
 
 
                         ' --- CDN.DodatkiHist : sprawdzenie czy był wykonany insert pierwszego rekordu czyli to w którym: DOD_DodId, DOD_PraId, DOD_Nazwa, DOD_RdzId, DOD_Rodzaj

@@ -34,7 +34,7 @@ Module GenerujDokumenty
         ' One append-mode file per local day; LOG_Path is joined with no separator, so it must end
         ' with one.
         SyncLock writeFileLOG_Zamek
-            writeFileLOG = New StreamWriter((My.Settings.LOG_Path & Format(Now, "yyyy_MM_dd") & ".log").ToString, True)
+            writeFileLOG = New StreamWriter(My.Settings.LOG_Path & Format(Now, "yyyy_MM_dd") & ".log", True)
             writeFileLOG.WriteLine("")
             writeFileLOG.WriteLine(web_IP_Addr & " ; " & Format(Now, "yyyy-MM-dd HH:mm:ss:fff") & " ; " & _par )
             writeFileLOG.Flush()

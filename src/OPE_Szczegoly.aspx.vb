@@ -179,7 +179,7 @@ Public Class OPE_Szczegoly
                                            "(Aplikacja, Operator, Haslo, ParamT_1, ParamT_4, Param_1, ParamT_8, Param_9)" & _
                                   " values (N'JK_WWW_Pulpit_Premiowy', N'" & TextBox_Login.Text.Trim.Replace("'", "''") & "', N'" & JK_KR_SHA1(TextBox_Haslo.Text.Trim) & "','" & _
                                   Session("OPE_Szczegoly_Typ") & "','" & ListBox1.SelectedItem.Text.Trim.Replace("'", "''") & "'," & _
-                                             IIf(CheckBox2.Checked = True, 1, 0) & ", N'" & ListBox1.SelectedValue.ToString.Trim.Replace("'", "''") & "'," & IIf(CheckBox_Eksport_OPT.Checked = True, 1, 0) & ")", "ID", "JK_Operatorzy", "WWW")
+                                             IIf(CheckBox2.Checked = True, 1, 0) & ", N'" & ListBox1.SelectedValue.Trim.Replace("'", "''") & "'," & IIf(CheckBox_Eksport_OPT.Checked = True, 1, 0) & ")", "ID", "JK_Operatorzy", "WWW")
 
             Else
                 ' Test unikalności loginu: ten sam login może mieć tylko edytowany użytkownik
@@ -194,7 +194,7 @@ Public Class OPE_Szczegoly
                                             ", ParamT_1 = '" & Session("OPE_Szczegoly_Typ") & "'" & _
                                             ", ParamT_4 = N'" & ListBox1.SelectedItem.Text.Trim.Replace("'", "''") & "'" & _
                                             ", Param_1 = " & IIf(CheckBox2.Checked = True, 1, 0) & _
-                                            ", ParamT_8 = N'" & ListBox1.SelectedValue.ToString.Trim.Replace("'", "''") & "'" & _
+                                            ", ParamT_8 = N'" & ListBox1.SelectedValue.Trim.Replace("'", "''") & "'" & _
                                             ", Param_9 = " & IIf(CheckBox_Eksport_OPT.Checked = True, 1, 0) & _
                                         " where ID = " & Session("OPE_Szczegoly_OSO_ID"), "WWW")
             End If

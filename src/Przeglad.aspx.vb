@@ -257,7 +257,7 @@ Public Class Przeglad
 
                     Dim PPe As DataTable
                     PPe = Tabela_Select("isnull(sum(Pe_Wartosc),0) as [Pe_Wartosc]", "JK_Pe", _
-                                        IIf(Session("Button_Kierownik") Or Session("Button_KNF") Or Session("Button_Kontrolny"), " (Pe_Region = '" & DropDownList_Region.SelectedValue.ToString.Trim & "') and ", "") &
+                                        IIf(Session("Button_Kierownik") Or Session("Button_KNF") Or Session("Button_Kontrolny"), " (Pe_Region = '" & DropDownList_Region.SelectedValue.Trim & "') and ", "") &
                                         " (Pe_Typ =2) and (Year(Pe_Data)= " & Session("Przeglad_Rok") & " and " & SQL_Kwartal & ") " & _
                                         IIf(Session("Button_Kierownik") = False And Session("Button_KNF") = False, " and Pe_Osoba = " & Session("Użytkownik_Optima_Operator"), ""), "", "WWW")
                     If PPe.Rows.Count > 0 Then
@@ -316,7 +316,7 @@ Public Class Przeglad
                                 "JK_Pe.Pe_Opis AS [opis / uwagi], JK_Operatorzy.Operator AS oceniający,  JK_Pe.Pe_ZaOkres AS [uwzględnij w], JK_Pe.Pe_ID AS ID"
 
                 Dim SQL_Tabela_PPo As String = "JK_Pe LEFT OUTER JOIN JK_Operatorzy ON JK_Pe.Pe_Operator = JK_Operatorzy.ID LEFT OUTER JOIN JK_PPo ON JK_Pe.Pe_Powod = JK_PPo.PPo_ID"
-                Dim SQL_Where_PPo As String = IIf(Session("Button_Kierownik") Or Session("Button_KNF") Or Session("Button_Kontrolny"), " (Pe_Region = '" & DropDownList_Region.SelectedValue.ToString.Trim & "') ", "")
+                Dim SQL_Where_PPo As String = IIf(Session("Button_Kierownik") Or Session("Button_KNF") Or Session("Button_Kontrolny"), " (Pe_Region = '" & DropDownList_Region.SelectedValue.Trim & "') ", "")
                 SQL_Where_PPo = SQL_Where_PPo & IIf(SQL_Where_PPo.Trim <> "", " and ", "") & " (Year(Pe_Data)= " & Session("Przeglad_Rok") & " and " & SQL_Kwartal & ") "
 
                 If DropDownList_Osoba_PPo.Visible Then
@@ -438,7 +438,7 @@ Public Class Przeglad
                                 "JK_Pe.Pe_Opis AS [opis / uwagi], JK_Operatorzy.Operator AS oceniający,  JK_Pe.Pe_ZaOkres AS [uwzględnij w], JK_Pe.Pe_ID AS ID"
 
                 Dim SQL_Tabela_PPr As String = "JK_Pe LEFT OUTER JOIN JK_Operatorzy ON JK_Pe.Pe_Operator = JK_Operatorzy.ID LEFT OUTER JOIN JK_PPr ON JK_Pe.Pe_Powod = JK_PPr.PPr_ID"
-                Dim SQL_Where_PPr As String = IIf(Session("Button_Kierownik") Or Session("Button_KNF") Or Session("Button_Kontrolny"), " (Pe_Region = '" & DropDownList_Region.SelectedValue.ToString.Trim & "') ", "")
+                Dim SQL_Where_PPr As String = IIf(Session("Button_Kierownik") Or Session("Button_KNF") Or Session("Button_Kontrolny"), " (Pe_Region = '" & DropDownList_Region.SelectedValue.Trim & "') ", "")
                 SQL_Where_PPr = SQL_Where_PPr & IIf(SQL_Where_PPr.Trim <> "", " and ", "") & " (Year(Pe_Data)= " & Session("Przeglad_Rok") & " and " & SQL_Kwartal & ") "
 
                 If DropDownList_Osoba_PPr.Visible Then

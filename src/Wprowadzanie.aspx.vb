@@ -482,8 +482,8 @@ Public Class Wprowadzanie
             ' Stored as month text, one space, year. Editing splits it back at the first space, so
             ' month texts must not contain a space.
             wartosci = wartosci & "N'" & Tekst(DropDownList_Misiac_Uwzglednij.SelectedItem.Text) & " " & TextBox_Rok_Uwzglednij.Text.Replace("'", "''") & "',"
-            wartosci = wartosci & "N'" & Tekst(DropDownList_Region.SelectedValue.ToString.Trim) & "',"
-            wartosci = wartosci & "N'" & Tekst(DropDownList_Salon.SelectedValue.ToString.Trim) & "',"
+            wartosci = wartosci & "N'" & Tekst(DropDownList_Region.SelectedValue.Trim) & "',"
+            wartosci = wartosci & "N'" & Tekst(DropDownList_Salon.SelectedValue.Trim) & "',"
             wartosci = wartosci & "getdate()"
 
             ' Tabela_WykonajPolecenie gives 0 when the statement fails.
