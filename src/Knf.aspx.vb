@@ -774,26 +774,26 @@ Public Class Knf
 
         For Each RowPom As GridViewRow In GridView_Blokowanie_PPo.Rows
 
-            If Not CType(CType(RowPom.Cells(3), DataControlFieldCell).Controls(0), CheckBox).Checked Then
+            If Not CType(RowPom.Cells(3).Controls(0), CheckBox).Checked Then
                 Dim ID_Region As String = ""
                 Dim ID_Salon As String = ""
                 Dim ID_rok_miesiac As String = ""
                 Dim ID_Pbo_ID As String = ""
 
                 Try
-                    For Each komorka In RowPom.Cells
-                        Select Case CType(komorka, DataControlFieldCell).ContainingField.HeaderText
+                    For Each komorka As DataControlFieldCell In RowPom.Cells
+                        Select Case komorka.ContainingField.HeaderText
                             Case "R"
-                                ID_Region = CType(komorka, DataControlFieldCell).Text
+                                ID_Region = komorka.Text
 
                             Case "S"
-                                ID_Salon = CType(komorka, DataControlFieldCell).Text
+                                ID_Salon = komorka.Text
 
                             Case "Rok i miesiąc"
-                                ID_rok_miesiac = CType(komorka, DataControlFieldCell).Text
+                                ID_rok_miesiac = komorka.Text
 
                             Case "ID"
-                                ID_Pbo_ID = CType(komorka, DataControlFieldCell).Text.Trim.Replace("&nbsp;", "")
+                                ID_Pbo_ID = komorka.Text.Trim.Replace("&nbsp;", "")
 
                         End Select
                     Next
@@ -818,26 +818,26 @@ Public Class Knf
     Protected Sub Button_Blokowanie_PPr_Zablokuj_Wszystkie_Click(sender As Object, e As EventArgs) Handles Button_Blokowanie_PPr_Zablokuj_Wszystkie.Click
         For Each RowPom As GridViewRow In GridView_Blokowanie_PPr.Rows
 
-            If Not CType(CType(RowPom.Cells(3), DataControlFieldCell).Controls(0), CheckBox).Checked Then
+            If Not CType(RowPom.Cells(3).Controls(0), CheckBox).Checked Then
                 Dim ID_Region As String = ""
                 Dim ID_Salon As String = ""
                 Dim ID_rok_miesiac As String = ""
                 Dim ID_Pbo_ID As String = ""
 
                 Try
-                    For Each komorka In RowPom.Cells
-                        Select Case CType(komorka, DataControlFieldCell).ContainingField.HeaderText
+                    For Each komorka As DataControlFieldCell In RowPom.Cells
+                        Select Case komorka.ContainingField.HeaderText
                             Case "R"
-                                ID_Region = CType(komorka, DataControlFieldCell).Text
+                                ID_Region = komorka.Text
 
                             Case "S"
-                                ID_Salon = CType(komorka, DataControlFieldCell).Text
+                                ID_Salon = komorka.Text
 
                             Case "Rok i miesiąc"
-                                ID_rok_miesiac = CType(komorka, DataControlFieldCell).Text
+                                ID_rok_miesiac = komorka.Text
 
                             Case "ID"
-                                ID_Pbo_ID = CType(komorka, DataControlFieldCell).Text.Trim.Replace("&nbsp;", "")
+                                ID_Pbo_ID = komorka.Text.Trim.Replace("&nbsp;", "")
 
                         End Select
                     Next
@@ -878,19 +878,19 @@ Public Class Knf
         Try
             Dim row_index = CType(CType(e.CommandSource, System.Web.UI.WebControls.Button).DataItemContainer, GridViewRow).RowIndex
 
-            For Each komorka In sender.Rows(row_index).Cells
-                Select Case CType(komorka, DataControlFieldCell).ContainingField.HeaderText
+            For Each komorka As DataControlFieldCell In sender.Rows(row_index).Cells
+                Select Case komorka.ContainingField.HeaderText
                     Case "R"
-                        ID_Region = CType(komorka, DataControlFieldCell).Text
+                        ID_Region = komorka.Text
 
                     Case "S"
-                        ID_Salon = CType(komorka, DataControlFieldCell).Text
+                        ID_Salon = komorka.Text
 
                     Case "Rok i miesiąc"
-                        ID_rok_miesiac = CType(komorka, DataControlFieldCell).Text
+                        ID_rok_miesiac = komorka.Text
 
                     Case "ID"
-                        ID_Pbo_ID = CType(komorka, DataControlFieldCell).Text.Trim.Replace("&nbsp;", "")
+                        ID_Pbo_ID = komorka.Text.Trim.Replace("&nbsp;", "")
 
                 End Select
             Next
@@ -931,19 +931,19 @@ Public Class Knf
         Try
             Dim row_index = CType(CType(e.CommandSource, System.Web.UI.WebControls.Button).DataItemContainer, GridViewRow).RowIndex
 
-            For Each komorka In sender.Rows(row_index).Cells
-                Select Case CType(komorka, DataControlFieldCell).ContainingField.HeaderText
+            For Each komorka As DataControlFieldCell In sender.Rows(row_index).Cells
+                Select Case komorka.ContainingField.HeaderText
                     Case "R"
-                        ID_Region = CType(komorka, DataControlFieldCell).Text
+                        ID_Region = komorka.Text
 
                     Case "S"
-                        ID_Salon = CType(komorka, DataControlFieldCell).Text
+                        ID_Salon = komorka.Text
 
                     Case "Rok i miesiąc"
-                        ID_rok_miesiac = CType(komorka, DataControlFieldCell).Text
+                        ID_rok_miesiac = komorka.Text
 
                     Case "ID"
-                        ID_Pbo_ID = CType(komorka, DataControlFieldCell).Text.Trim.Replace("&nbsp;", "")
+                        ID_Pbo_ID = komorka.Text.Trim.Replace("&nbsp;", "")
 
                 End Select
             Next
@@ -981,12 +981,12 @@ Public Class Knf
         If e.Row.RowType = DataControlRowType.DataRow Then
             Try
                 Dim row As GridViewRow = e.Row
-                Dim pom As Boolean = CType(CType(row.Cells(4), DataControlFieldCell).Controls(0), CheckBox).Checked
+                Dim pom As Boolean = CType(row.Cells(4).Controls(0), CheckBox).Checked
                 If pom Then
                     row.Cells(5).Controls.Clear()
                     row.Cells(6).Controls.Clear()
                 Else
-                    Dim blokada As Boolean = CType(CType(row.Cells(3), DataControlFieldCell).Controls(0), CheckBox).Checked
+                    Dim blokada As Boolean = CType(row.Cells(3).Controls(0), CheckBox).Checked
 
 
                     If blokada Then
@@ -1006,12 +1006,12 @@ Public Class Knf
         If e.Row.RowType = DataControlRowType.DataRow Then
             Try
                 Dim row As GridViewRow = e.Row
-                Dim pom As Boolean = CType(CType(row.Cells(4), DataControlFieldCell).Controls(0), CheckBox).Checked
+                Dim pom As Boolean = CType(row.Cells(4).Controls(0), CheckBox).Checked
                 If pom Then
                     row.Cells(5).Controls.Clear()
                     row.Cells(6).Controls.Clear()
                 Else
-                    Dim blokada As Boolean = CType(CType(row.Cells(3), DataControlFieldCell).Controls(0), CheckBox).Checked
+                    Dim blokada As Boolean = CType(row.Cells(3).Controls(0), CheckBox).Checked
 
 
                     If blokada Then
