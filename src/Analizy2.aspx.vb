@@ -468,8 +468,6 @@ Public Class Analizy2
 
         For Each x As GridViewRow In GridView_Premie.Rows
             Try
-                Dim Lab_Imie_Nazwisko As Label = CType(x.FindControl("Label1"), Label)
-                Dim Label1 As String = Lab_Imie_Nazwisko.Text
                 Dim TextBox1 As TextBox = CType(x.FindControl("TextBox1"), TextBox)
                 ' Dots become commas before CDbl, so "1500.50" parses as "1500,50" under a
                 ' comma-decimal culture. The value goes back to dot form when it is written into

@@ -20,9 +20,7 @@ Module GenerujDokumenty
 
                 ' Each forwarded address gets " # " appended, so "a, b" gives "a #  b # ".
                 For Each ipi As String In returnIP.Split(New Char() {","c})
-                    Dim ipAddress As String = ipi
-                    
-                    web_IP_Addr &= ipAddress & " # "
+                    web_IP_Addr &= ipi & " # "
                 Next
             End If
             

@@ -538,7 +538,7 @@ Public Class Przeglad
         Dim ID As Integer = -1
         Try
             Dim index As Integer = Convert.ToInt32(e.CommandArgument)
-            For Each KOMORKA As DataControlFieldCell In GridView_PPr.Rows(Convert.ToInt32(e.CommandArgument)).Cells
+            For Each KOMORKA As DataControlFieldCell In GridView_PPr.Rows(index).Cells
                 If KOMORKA.ContainingField.HeaderText = "ID" Then
                     ID = KOMORKA.Text
                     Exit For
@@ -573,7 +573,7 @@ Public Class Przeglad
         Dim ID As Integer = -1
         Try
             Dim index As Integer = Convert.ToInt32(e.CommandArgument)
-            For Each KOMORKA As DataControlFieldCell In GridView_PPo.Rows(Convert.ToInt32(e.CommandArgument)).Cells
+            For Each KOMORKA As DataControlFieldCell In GridView_PPo.Rows(index).Cells
                 If KOMORKA.ContainingField.HeaderText = "ID" Then
                     ID = KOMORKA.Text
                     Exit For
