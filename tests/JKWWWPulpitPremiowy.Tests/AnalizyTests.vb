@@ -2,7 +2,7 @@ Imports System.Net
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-' Jobs 8 and 9: analyses (Analizy1.aspx) and quarterly bonuses (Analizy2.aspx). Years 2041-2043.
+' Analyses (Analizy1.aspx) and quarterly bonuses (Analizy2.aspx). Years 2041-2043.
 Public Class AnalizyTests
 
     Private Const PN As String = "F/SIEC/PN/", GDA As String = "F/SIEC/PN/GDA/", SZC As String = "F/SIEC/PN/SZC/"

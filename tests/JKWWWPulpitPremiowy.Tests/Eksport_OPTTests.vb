@@ -3,7 +3,7 @@ Imports System.IO
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-' Job 10: export to the payroll database (Eksport_OPT.aspx). Years 2044-2048, region PD.
+' Export to the payroll database (Eksport_OPT.aspx). Years 2044-2048, region PD.
 Public Class Eksport_OPTTests
 
     Private Const PD As String = "F/SIEC/PD/", KRK As String = "F/SIEC/PD/KRK/", KAT As String = "F/SIEC/PD/KAT/"

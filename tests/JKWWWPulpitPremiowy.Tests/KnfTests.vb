@@ -2,7 +2,7 @@ Imports System.Net
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-' Job 7: administration (Knf.aspx) - shops tree, reason catalogues, user lists, locking months (years 2035-2039).
+' Administration (Knf.aspx) - shops tree, reason catalogues, user lists, locking months (years 2035-2039).
 Public Class KnfTests
 
     Private Const Cel As String = "ctl00$ContentPlaceHolder1$"

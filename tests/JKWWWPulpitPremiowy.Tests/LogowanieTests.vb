@@ -1,6 +1,6 @@
 Imports Xunit
 
-' Jobs 1 and 2: sign in, sign out and back, the master page.
+' Sign in, sign out and back, the master page.
 Public Class LogowanieTests
 
     <Fact>

@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-' Job 6 (own profile) and the users part of job 7 (OPE_Szczegoly.aspx from Knf.aspx); each test makes its own user.
+' Own profile and the users of the administration (OPE_Szczegoly.aspx from Knf.aspx); each test makes its own user.
 Public Class OPE_SzczegolyTests
 
     <Fact>

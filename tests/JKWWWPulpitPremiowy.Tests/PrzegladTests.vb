@@ -2,7 +2,7 @@ Imports System.Net
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-' Jobs 3 and 4: the overview of bonuses and deductions, shop funding (years 2031-2034; region PD of ADMIN).
+' The overview of bonuses and deductions, shop funding (years 2031-2034; region PD of ADMIN).
 Public Class PrzegladTests
 
     <Fact>

@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-' Job 5: recording and editing a bonus or a deduction (years 2033-2034; region PD of ADMIN).
+' Recording and editing a bonus or a deduction (years 2033-2034; region PD of ADMIN).
 Public Class WprowadzanieTests
 
     <Fact>
